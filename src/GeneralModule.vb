@@ -81,6 +81,13 @@ Module GeneralModule
         End If
     End Sub
 
+    ''' <summary>The entry types AddLine writes.</summary>
+    Public Enum enumLogType
+        Information = 1
+        Warning = 2
+        [Error] = 3
+    End Enum
+
     ''' <summary>
     ''' Writes one entry in the Configuration Manager log format; Type 1 is information and 3 is an
     ''' error. The file is opened and closed for each line, so each entry is on disk before the next
@@ -121,7 +128,7 @@ Module GeneralModule
     ''' CDate parses with the current culture.
     ''' </summary>
     Public Function LogDate(ByVal sDate As String) As String
-        Dim sDay As String = Day(CDate(sDate))
+        Dim sDay As String = DateAndTime.Day(CDate(sDate))
         Dim sMonth As String = Month(CDate(sDate))
         Dim sYear As String = Year(CDate(sDate))
         LogDate = sMonth & "-" & sDay & "-" & sYear

@@ -70,6 +70,25 @@ Module LicenseKeyModule
 
     End Sub
 
+    ''' <summary>
+    ''' Writes the licence key and company name into the appSettings of another program's config
+    ''' file (the client program's EWR5-Computer.exe.Config), as SaveToConfig does for this one.
+    ''' Like SaveToConfig it only sets keys the file already has.
+    ''' </summary>
+    Public Sub EditConfigFile(ByVal sConfigFile As String)
+        Try
+            Dim oMap As New ExeConfigurationFileMap()
+            oMap.ExeConfigFilename = sConfigFile
+            Dim oConfig As Configuration = ConfigurationManager.OpenMappedExeConfiguration(oMap, ConfigurationUserLevel.None)
+            oConfig.AppSettings.Settings("LicenseKey").Value = gsLicenseKey
+            oConfig.AppSettings.Settings("CompanyName").Value = gsCompanyName
+            oConfig.Save(ConfigurationSaveMode.Modified)
+            AddLine("License Key written to: " & sConfigFile, 1)
+        Catch ex As Exception
+            AddLine("Error in EditConfigFile: " & ex.Message, 3)
+        End Try
+    End Sub
+
     Public Sub ReadFromConfig(ByVal sName As Object, ByRef sValue As Object)
         sValue = Config.AppSettings.Settings(CType(sName, String)).Value
     End Sub

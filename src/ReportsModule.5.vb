@@ -274,6 +274,133 @@ Partial Module ReportsModule
     End Sub
 #End Region
 
+#Region "ES_SQL05, ES_SQL12, ES_SQL14"
+    Private Sub SQL2005ConfigMOFEdits()
+        AppendSQLConfigView("2005", "ES_SQL05", "computermanagement")
+    End Sub
+
+    Private Sub SQL2012ConfigMOFEdits()
+        AppendSQLConfigView("2012", "ES_SQL12", "computermanagement11")
+    End Sub
+
+    Private Sub SQL2014ConfigMOFEdits()
+        AppendSQLConfigView("2014", "ES_SQL14", "computermanagement12")
+    End Sub
+
+    ''' <summary>
+    ''' The ES_SQL08 view of WriteSQL2008ConfigMof for another SQL Server version: the same
+    ''' sqlServiceAdvancedProperty properties and keys, read from that version's WMI namespace.
+    ''' Written once; the class line is the marker.
+    ''' </summary>
+    Private Sub AppendSQLConfigView(ByVal sVersion As String, ByVal sClass As String, ByVal sWMINamespace As String)
+        Dim sw As IO.StreamWriter
+        If CheckMOFforEdit("class " & sClass) = False Then
+            sw = New IO.StreamWriter(msPathToEdit, True)
+            Try
+                sw.WriteLine("")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("// SQL " & sVersion & " Properties")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("[Union, ViewSources{""select IsReadOnly,PropertyIndex,PropertyName,PropertyNumValue,PropertyStrValue,PropertyValueType,ServiceName,SqlServiceType from sqlServiceAdvancedProperty""},ViewSpaces{""\\\\.\\root\\microsoft\\sqlserver\\" & sWMINamespace & """},dynamic,Provider(""MS_VIEW_INSTANCE_PROVIDER"")]")
+                sw.WriteLine("")
+                sw.WriteLine("class " & sClass)
+                sw.WriteLine("")
+                sw.WriteLine("{")
+                sw.WriteLine("    [PropertySources{""IsReadOnly""}        ] boolean IsReadOnly; ")
+                sw.WriteLine("    [PropertySources{""PropertyIndex""},key ] uint32 PropertyIndex;")
+                sw.WriteLine("    [PropertySources{""PropertyName""},key  ] string PropertyName;")
+                sw.WriteLine("    [PropertySources{""PropertyNumValue""}  ] uint32 PropertyNumValue;")
+                sw.WriteLine("    [PropertySources{""PropertyStrValue""}  ] string PropertyStrValue;")
+                sw.WriteLine("    [PropertySources{""PropertyValueType""} ] uint32 PropertyValueType;")
+                sw.WriteLine("    [PropertySources{""ServiceName""},key ] string ServiceName;")
+                sw.WriteLine("    [PropertySources{""SqlServiceType""},key ] uint32 SqlServiceType;")
+                sw.WriteLine("};")
+                sw.WriteLine("")
+                sw.Flush()
+                sw.Close()
+                AddLine("Config SQL " & sVersion & " Edit complete.", enumLogType.Information)
+            Catch ex As Exception
+                AddLine("Error handler triggered in SQL" & sVersion & "ConfigMOFEdits.", enumLogType.Warning)
+            End Try
+        End If
+    End Sub
+#End Region
+
+#Region "ES_Printers"
+    ''' <summary>
+    ''' A view over Win32_Printer with the properties ES_Printers reports, keyed by DeviceID.
+    ''' </summary>
+    Private Sub PrinterConfigMOFEdit()
+        Dim sw As IO.StreamWriter
+        If CheckMOFforEdit("class ES_Printers") = False Then
+            sw = New IO.StreamWriter(msPathToEdit, True)
+            Try
+                sw.WriteLine("")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("// Ralrato Printer View")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("[Union, ViewSources{""Select CapabilityDescriptions,Default,DeviceID,DriverName,PrinterPaperNames,PortName from Win32_Printer""},ViewSpaces{""\\\\.\\root\\Cimv2""},dynamic,Provider(""MS_VIEW_INSTANCE_PROVIDER"")]")
+                sw.WriteLine("")
+                sw.WriteLine("class ES_Printers")
+                sw.WriteLine("")
+                sw.WriteLine("{")
+                sw.WriteLine("    [PropertySources{""CapabilityDescriptions""}] string" & vbTab & "CapabilityDescriptions[];")
+                sw.WriteLine("    [PropertySources{""Default""}         ] boolean" & vbTab & "Default;")
+                sw.WriteLine("    [PropertySources{""DeviceID""}, Key   ] string" & vbTab & "DeviceID;")
+                sw.WriteLine("    [PropertySources{""DriverName""}      ] string" & vbTab & "DriverName;")
+                sw.WriteLine("    [PropertySources{""PrinterPaperNames""}] string" & vbTab & "PrinterPaperNames[];")
+                sw.WriteLine("    [PropertySources{""PortName""}        ] string" & vbTab & "PortName;")
+                sw.WriteLine("};")
+                sw.WriteLine("")
+                sw.Flush()
+                sw.Close()
+                AddLine("Config Printer Edit complete.", enumLogType.Information)
+            Catch ex As Exception
+                AddLine("Error handler triggered in PrinterConfigMOFEdit.", enumLogType.Warning)
+            End Try
+        End If
+    End Sub
+#End Region
+
+#Region "ES_WEI"
+    ''' <summary>
+    ''' A view over Win32_WinSAT with the Windows Experience Index scores ES_WEI reports, keyed by
+    ''' TimeTaken.
+    ''' </summary>
+    Private Sub WEIConfigMOFEdit()
+        Dim sw As IO.StreamWriter
+        If CheckMOFforEdit("class ES_WEI") = False Then
+            sw = New IO.StreamWriter(msPathToEdit, True)
+            Try
+                sw.WriteLine("")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("// Ralrato Windows Experience Index View")
+                sw.WriteLine("//----------------------------------------------------")
+                sw.WriteLine("[Union, ViewSources{""Select TimeTaken,WinSPRLevel,WinSATAssessmentState,CPUScore,D3DScore,DiskScore,GraphicsScore,MemoryScore from Win32_WinSAT""},ViewSpaces{""\\\\.\\root\\Cimv2""},dynamic,Provider(""MS_VIEW_INSTANCE_PROVIDER"")]")
+                sw.WriteLine("")
+                sw.WriteLine("class ES_WEI")
+                sw.WriteLine("")
+                sw.WriteLine("{")
+                sw.WriteLine("    [PropertySources{""TimeTaken""}, Key  ] string" & vbTab & "TimeTaken;")
+                sw.WriteLine("    [PropertySources{""WinSPRLevel""}     ] real32" & vbTab & "WinSPRLevel;")
+                sw.WriteLine("    [PropertySources{""WinSATAssessmentState""}] uint32" & vbTab & "WinSATAssessmentState;")
+                sw.WriteLine("    [PropertySources{""CPUScore""}        ] real32" & vbTab & "CPUScore;")
+                sw.WriteLine("    [PropertySources{""D3DScore""}        ] real32" & vbTab & "D3DScore;")
+                sw.WriteLine("    [PropertySources{""DiskScore""}       ] real32" & vbTab & "DiskScore;")
+                sw.WriteLine("    [PropertySources{""GraphicsScore""}   ] real32" & vbTab & "GraphicsScore;")
+                sw.WriteLine("    [PropertySources{""MemoryScore""}     ] real32" & vbTab & "MemoryScore;")
+                sw.WriteLine("};")
+                sw.WriteLine("")
+                sw.Flush()
+                sw.Close()
+                AddLine("Config WEI Edit complete.", enumLogType.Information)
+            Catch ex As Exception
+                AddLine("Error handler triggered in WEIConfigMOFEdit.", enumLogType.Warning)
+            End Try
+        End If
+    End Sub
+#End Region
+
 #Region "Proxy"
     Private Sub AddInProxyEditToConfig()
         Dim sw As IO.StreamWriter

@@ -449,7 +449,7 @@ Partial Module ReportsModule
             ' The four SQL versions share one backup and rename of Configuration.mof. Adding a
             ' version means adding its writer before RenameMOF.
             SQL2005ConfigMOFEdits()
-            SQL2008ConfigMOFEdits()
+            WriteSQL2008ConfigMof()
             SQL2012ConfigMOFEdits()
             SQL2014ConfigMOFEdits()
 
