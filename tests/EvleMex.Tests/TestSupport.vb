@@ -44,3 +44,144 @@ Module TestSupport
         oType.GetField(sName, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, oValue)
     End Sub
 End Module
+
+''' <summary>
+''' A site server for the tests, as the start command lays it out: Mono's registry (Setup key,
+''' install folder, client log path, Power BI key) and a site folder, fixed once per test process
+''' (Mono caches registry keys), laid out afresh for each test with a copy of the site data of the
+''' SMS Provider stand-in.
+''' </summary>
+Module TestSite
+    Private msRoot As String
+
+    Public ReadOnly Property Root As String
+        Get
+            Return msRoot
+        End Get
+    End Property
+
+    ''' <summary>Lays out a fresh site; sSiteData edits the stand-in's site data text.</summary>
+    Public Sub Prepare(Optional ByVal iType As Integer = 1, Optional ByVal sSiteData As Func(Of String, String) = Nothing)
+        If msRoot Is Nothing Then
+            msRoot = NewScratchDir()
+            Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(msRoot, "registry"))
+            SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Installation Directory", Path.Combine(msRoot, "site"))
+            SetRegistry("SOFTWARE\Ralrato\Custom_Setup", "File_Location", ContentDir)
+            SetRegistry("SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties", "Local SMS Path", Path.Combine(msRoot, "client") & "/")
+            SetRegistry("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", "Version", "15.0")
+        End If
+        SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Type", iType)
+        For Each sDir In {"site", "client"}
+            If Directory.Exists(Path.Combine(msRoot, sDir)) Then Directory.Delete(Path.Combine(msRoot, sDir), True)
+        Next
+        Dim sHinv As String = Path.Combine(msRoot, "site", "inboxes", "clifiles.src", "hinv")
+        Directory.CreateDirectory(sHinv)
+        Directory.CreateDirectory(Path.Combine(msRoot, "client", "logs"))
+        For Each sMof In {"Configuration.mof", "sms_def.mof"}
+            File.Copy(Path.Combine(ContentDir, sMof), Path.Combine(sHinv, sMof))
+        Next
+        Dim sData As String = File.ReadAllText(Path.Combine(ContentDir, "site.xml"))
+        ' A new file each time, so the stand-in reads it afresh.
+        Dim sSiteFile As String = Path.Combine(msRoot, "site-" & Guid.NewGuid().ToString("N") & ".xml")
+        File.WriteAllText(sSiteFile, If(sSiteData Is Nothing, sData, sSiteData(sData)))
+        Environment.SetEnvironmentVariable("EVLEMEX_SITE_DATA", sSiteFile)
+        gsLogFileName = Path.Combine(msRoot, "client", "logs", "EvleMex.log")
+    End Sub
+
+    ''' <summary>Sets a value and writes the key to disk, where differently spelt paths read it.</summary>
+    Public Sub SetRegistry(ByVal sKey As String, ByVal sName As String, ByVal oValue As Object)
+        Using oKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey(sKey)
+            oKey.SetValue(sName, oValue)
+        End Using
+    End Sub
+
+    ''' <summary>The site data as the stand-in has kept it.</summary>
+    Public Function SiteData() As XDocument
+        Return XDocument.Load(Environment.GetEnvironmentVariable("EVLEMEX_SITE_DATA"))
+    End Function
+End Module
+
+''' <summary>
+''' Watches the windows the program opens while a test runs on this thread: answers each message
+''' box (recording its text) and hands every other visible form to OnForm, on the form's thread,
+''' until OnForm returns True for it. A form still open after 30 seconds is closed, so no test hangs.
+''' </summary>
+Public Class FormWatcher
+    Implements IDisposable
+
+    Public ReadOnly Messages As New List(Of String)
+    Public MessageAnswer As DialogResult = DialogResult.OK
+    Public OnForm As Func(Of Form, Boolean)
+    Private ReadOnly moDone As New HashSet(Of Form)
+    Private mbStop As Boolean
+    Private ReadOnly moThread As Threading.Thread
+
+    Public Sub New(Optional ByVal oOnForm As Func(Of Form, Boolean) = Nothing)
+        OnForm = oOnForm
+        moThread = New Threading.Thread(AddressOf Watch) With {.IsBackground = True}
+        moThread.Start()
+    End Sub
+
+    Private Sub Watch()
+        Dim dStart As Date = Now
+        While Not mbStop
+            Threading.Thread.Sleep(100)
+            Dim oForms() As Form
+            Try
+                oForms = Application.OpenForms.Cast(Of Form)().ToArray()
+            Catch
+                Continue While
+            End Try
+            For Each oForm In oForms
+                If moDone.Contains(oForm) OrElse Not oForm.IsHandleCreated OrElse Not oForm.Visible Then Continue For
+                Try
+                    If oForm.GetType().Name = "MessageBoxForm" Then
+                        moDone.Add(oForm)
+                        oForm.Invoke(Sub()
+                                         Dim oText = oForm.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                                         SyncLock Messages
+                                             Messages.Add(If(oText?.GetValue(oForm), oForm.Text).ToString())
+                                         End SyncLock
+                                         oForm.DialogResult = MessageAnswer
+                                     End Sub)
+                    ElseIf (Now - dStart).TotalSeconds > 30 Then
+                        moDone.Add(oForm)
+                        oForm.Invoke(Sub() oForm.Close())
+                    ElseIf OnForm IsNot Nothing Then
+                        Dim bHandled As Boolean
+                        oForm.Invoke(Sub() bHandled = OnForm(oForm))
+                        If bHandled Then moDone.Add(oForm)
+                    End If
+                Catch ex As Exception
+                    ' The form closed meanwhile; look again.
+                End Try
+            Next
+        End While
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        mbStop = True
+        moThread.Join()
+    End Sub
+End Class
+
+Module UiThread
+    ''' <summary>
+    ''' Runs a step of the program on a thread of its own, as Application.Exit leaves its thread's
+    ''' message queue closed to later dialogs; the step's exception is rethrown here.
+    ''' </summary>
+    Public Sub Run(ByVal oStep As Action)
+        Dim oError As Exception = Nothing
+        Dim oThread As New Threading.Thread(Sub()
+                                                Try
+                                                    oStep()
+                                                Catch ex As Exception
+                                                    oError = ex
+                                                End Try
+                                            End Sub)
+        oThread.SetApartmentState(Threading.ApartmentState.STA)
+        oThread.Start()
+        oThread.Join()
+        If oError IsNot Nothing Then Throw New Exception(oError.Message, oError)
+    End Sub
+End Module

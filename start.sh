@@ -1,0 +1,49 @@
+#!/usr/bin/env bash
+# Starts EvleMex here as it starts on a Configuration Manager site server, against the stand-ins
+# in stubs/ (README.md, "Stand-ins"). Builds if needed, lays out run/ (install folder, site
+# folder, client logs, Mono registry, site data), then, inside a private network namespace where
+# this machine's name resolves to loopback, starts the stand-in servers and runs
+#   MONO_IOMAP=all mono EvleMex.exe /XML"<file>"
+# on the display, or under Xvfb where there is none. Arguments go to EvleMex.exe; without any,
+# /XML"run/install/EvleMex.xml". Set EVLEMEX_RUN to lay out elsewhere.
+set -euo pipefail
+here=$(cd "$(dirname "$0")" && pwd)
+run="${EVLEMEX_RUN:-$here/run}"
+export MONO_REGISTRY_PATH="$run/registry" EVLEMEX_SITE_DATA="$run/site.xml" MONO_IOMAP=all
+
+if [ "${1:-}" = "--in-netns" ]; then
+  shift
+  ip link set lo up
+  cd "$run/install"
+  # A Windows path (backslashes, which MONO_IOMAP maps): the command line reader ends a value at "/".
+  xml="$run/install/EvleMex.xml"
+  [ $# -gt 0 ] || set -- "/XML\"${xml//\//\\}\""
+  display=(); [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
+  exec "${display[@]}" mono EvleMex.exe "$@"
+fi
+
+cd "$here"
+dotnet build src/EvleMex.vbproj -nologo -v q
+dotnet build stubs/System.Management/System.Management.vbproj -nologo -v q
+
+rm -rf "$run"
+mkdir -p "$run/install" "$run/site/inboxes/clifiles.src/hinv" "$run/client/logs"
+cp -r src/bin/Debug/net48/. "$run/install/"
+cp stubs/System.Management/bin/Debug/net48/{System.Management,SmsProvider}.dll "$run/install/"
+cp stubs/SmsProvider/site.xml "$run/site.xml"
+cp stubs/SiteServer/hinv/*.mof "$run/site/inboxes/clifiles.src/hinv/"
+
+# Mono's registry: one folder a key (in lower case), its values in values.xml.
+regvalues() { # key path, then name type value triples
+  local dir="$MONO_REGISTRY_PATH/LocalMachine/$(echo "$1" | tr 'A-Z' 'a-z')"; shift
+  mkdir -p "$dir"
+  { echo "<values>"
+    while [ $# -gt 0 ]; do echo "<value name=\"$1\" type=\"$2\">$3</value>"; shift 3; done
+    echo "</values>"; } > "$dir/values.xml"
+}
+regvalues "software/microsoft/sms/setup" "Type" int 1 "Installation Directory" string "$run/site"
+regvalues "software/ralrato/custom_setup" "File_Location" string "$run/install"
+regvalues "software/microsoft/sms/client/configuration/client properties" "Local SMS Path" string "$run/client/"
+regvalues "software/microsoft/microsoft sql server/pbirs" "Version" string "15.0"
+
+exec unshare -n "$0" --in-netns "$@"
