@@ -1,11 +1,12 @@
 #!/usr/bin/env bash
 # Starts EvleMex here as it starts on a Configuration Manager site server, against the stand-ins
 # in stubs/ (README.md, "Stand-ins"). Builds if needed, lays out run/ (install folder, site
-# folder, client logs, Mono registry, site data), then, inside a private network namespace where
-# this machine's name resolves to loopback, starts the stand-in servers and runs
+# folder, client logs, Mono registry, site data, stand-ins), then, inside a private network
+# namespace where this machine's name resolves to loopback, starts the stand-in servers and runs
 #   MONO_IOMAP=all mono EvleMex.exe /XML"<file>"
 # on the display, or under Xvfb where there is none. Arguments go to EvleMex.exe; without any,
-# /XML"run/install/EvleMex.xml". Set EVLEMEX_RUN to lay out elsewhere.
+# /XML"run/install/EvleMex.xml". Set EVLEMEX_RUN to lay out elsewhere. After a run:
+#   mono run/stubs/ReportServer.exe --list run/reportserver   (the reporting point's catalog)
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run="${EVLEMEX_RUN:-$here/run}"
@@ -14,22 +15,26 @@ export MONO_REGISTRY_PATH="$run/registry" EVLEMEX_SITE_DATA="$run/site.xml" MONO
 if [ "${1:-}" = "--in-netns" ]; then
   shift
   ip link set lo up
+  trap 'kill $(jobs -p) 2> /dev/null' EXIT
+  mono "$run/stubs/ReportServer.exe" --data "$run/reportserver" --site PS1 > "$run/reportserver.log" 2>&1 &
   cd "$run/install"
   # A Windows path (backslashes, which MONO_IOMAP maps): the command line reader ends a value at "/".
   xml="$run/install/EvleMex.xml"
   [ $# -gt 0 ] || set -- "/XML\"${xml//\//\\}\""
   display=(); [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
-  exec "${display[@]}" mono EvleMex.exe "$@"
+  "${display[@]}" mono EvleMex.exe "$@"
 fi
 
 cd "$here"
 dotnet build src/EvleMex.vbproj -nologo -v q
 dotnet build stubs/System.Management/System.Management.vbproj -nologo -v q
+dotnet build stubs/ReportServer/ReportServer.vbproj -nologo -v q
 
 rm -rf "$run"
-mkdir -p "$run/install" "$run/site/inboxes/clifiles.src/hinv" "$run/client/logs"
+mkdir -p "$run/install" "$run/site/inboxes/clifiles.src/hinv" "$run/client/logs" "$run/stubs"
 cp -r src/bin/Debug/net48/. "$run/install/"
 cp stubs/System.Management/bin/Debug/net48/{System.Management,SmsProvider}.dll "$run/install/"
+cp stubs/ReportServer/bin/Debug/net48/ReportServer.exe "$run/stubs/"
 cp stubs/SmsProvider/site.xml "$run/site.xml"
 cp stubs/SiteServer/hinv/*.mof "$run/site/inboxes/clifiles.src/hinv/"
 

@@ -55,6 +55,7 @@ Partial Module ReportsModule
                 httpWebRequest29.Method = "Delete"
                 httpWebRequest29.UseDefaultCredentials = True
                 Dim httpResponse29 = DirectCast(httpWebRequest29.GetResponse(), HttpWebResponse)
+                httpResponse29.Close()
             Catch ex As Exception
                 AddLine("Error deleting report: " & ex.Message, 1)
             End Try
@@ -85,6 +86,7 @@ Partial Module ReportsModule
             Dim httpResponse = DirectCast(httpWebRequest.GetResponse(), HttpWebResponse)
 
             AddLine("....Status Code: " & httpResponse.StatusCode.ToString(), 1)
+            httpResponse.Close()
         Catch ex As Exception
             AddLine("....Error in UploadReport: " & ex.Message, 3)
         End Try

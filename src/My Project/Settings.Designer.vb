@@ -16,7 +16,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSetting(),
          Global.System.Configuration.SpecialSetting(Global.System.Configuration.SpecialSetting.WebServiceUrl),
-         Global.System.Configuration.DefaultSettingValue("http://localhost:8080/Tracker_Service.asmx")>
+         Global.System.Configuration.DefaultSettingValue("http://localhost/Tracker_Service.asmx")>
         Public ReadOnly Property EvleMex_com_ralratodownloads_Tracker_Service() As String
             Get
                 Return CType(Me("EvleMex_com_ralratodownloads_Tracker_Service"), String)

@@ -185,3 +185,35 @@ Module UiThread
         If oError IsNot Nothing Then Throw New Exception(oError.Message, oError)
     End Sub
 End Module
+
+''' <summary>
+''' The Reporting Services and tracker stand-in, listening on port 80 from the first test that
+''' needs it (the program's proxy keeps its connections open), with a fresh catalog for each test.
+''' </summary>
+Public Class ReportServerSite
+    Private Shared moServer As ReportServerStandIn.Server
+
+    Public ReadOnly DataFolder As String = NewScratchDir()
+
+    Public Sub New()
+        Dim oCatalog As New ReportServerStandIn.Catalog(DataFolder, "PS1")
+        If moServer Is Nothing Then
+            moServer = New ReportServerStandIn.Server("http://+:80/", oCatalog)
+            Dim oThread As New Threading.Thread(AddressOf moServer.Run) With {.IsBackground = True}
+            oThread.Start()
+        End If
+        moServer.Catalog = oCatalog
+    End Sub
+
+    Public ReadOnly Property Catalog As ReportServerStandIn.Catalog
+        Get
+            Return moServer.Catalog
+        End Get
+    End Property
+
+    Public Shared ReadOnly Property Url As String
+        Get
+            Return "http://" & Environment.MachineName & "/ReportServer/ReportService2010.asmx"
+        End Get
+    End Property
+End Class
