@@ -7,6 +7,7 @@
 # on the display, or under Xvfb where there is none. Arguments go to EvleMex.exe; without any,
 # /XML"run/install/EvleMex.xml". Set EVLEMEX_RUN to lay out elsewhere. After a run:
 #   mono run/stubs/ReportServer.exe --list run/reportserver   (the reporting point's catalog)
+#   mono run/stubs/SqlServer.exe --list run/sqlserver         (the site database's objects)
 set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run="${EVLEMEX_RUN:-$here/run}"
@@ -17,6 +18,8 @@ if [ "${1:-}" = "--in-netns" ]; then
   ip link set lo up
   trap 'kill $(jobs -p) 2> /dev/null' EXIT
   mono "$run/stubs/ReportServer.exe" --data "$run/reportserver" --site PS1 > "$run/reportserver.log" 2>&1 &
+  mono "$run/stubs/SqlServer.exe" --data "$run/sqlserver" > "$run/sqlserver.log" 2>&1 &
+  . "$here/stubs/SqlServer/kerberos.sh" "$run/krb5"
   cd "$run/install"
   # A Windows path (backslashes, which MONO_IOMAP maps): the command line reader ends a value at "/".
   xml="$run/install/EvleMex.xml"
@@ -29,12 +32,14 @@ cd "$here"
 dotnet build src/EvleMex.vbproj -nologo -v q
 dotnet build stubs/System.Management/System.Management.vbproj -nologo -v q
 dotnet build stubs/ReportServer/ReportServer.vbproj -nologo -v q
+dotnet build stubs/SqlServer/SqlServer.vbproj -nologo -v q
 
 rm -rf "$run"
-mkdir -p "$run/install" "$run/site/inboxes/clifiles.src/hinv" "$run/client/logs" "$run/stubs"
+mkdir -p "$run/install" "$run/site/inboxes/clifiles.src/hinv" "$run/client/logs" "$run/stubs" "$run/sqlserver"
 cp -r src/bin/Debug/net48/. "$run/install/"
 cp stubs/System.Management/bin/Debug/net48/{System.Management,SmsProvider}.dll "$run/install/"
-cp stubs/ReportServer/bin/Debug/net48/ReportServer.exe "$run/stubs/"
+cp stubs/ReportServer/bin/Debug/net48/ReportServer.exe stubs/SqlServer/bin/Debug/net48/SqlServer.exe "$run/stubs/"
+cp stubs/SqlServer/CM_PS1.xml "$run/sqlserver/"
 cp stubs/SmsProvider/site.xml "$run/site.xml"
 cp stubs/SiteServer/hinv/*.mof "$run/site/inboxes/clifiles.src/hinv/"
 

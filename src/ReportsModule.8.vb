@@ -364,6 +364,8 @@ Partial Module ReportsModule
 
         End If
 
+        mConn = New SqlConnection(msgoConnectionString)
+        ExecuteSQLStmt(sSql, "Security on synonyms")
     End Sub
 
     Public Sub GetDatabaseName()

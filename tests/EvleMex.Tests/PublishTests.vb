@@ -13,6 +13,7 @@ Public Class PublishTests
         ReadNewXMLFileFormat()
         gsDir = ContentDir
         moSite = New ReportServerSite()
+        Call New SqlServerSite() ' the site database too: Install reaches it first
         ' The state the wizard's pages leave for Install: options, reporting point, folder, reports.
         gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False
         gbCreatePackage = False

@@ -217,3 +217,43 @@ Public Class ReportServerSite
         End Get
     End Property
 End Class
+
+''' <summary>
+''' The SQL Server stand-in on port 1433 from the first test that needs it, serving for each test a
+''' fresh copy of the site database (CM_PS1), which sDatabase may edit.
+''' </summary>
+Public Class SqlServerSite
+    Private Shared moServer As SqlServerStandIn.Server
+
+    Public ReadOnly DataFolder As String = NewScratchDir()
+
+    Public Sub New(Optional ByVal sDatabase As Func(Of String, String) = Nothing)
+        Dim sText As String = File.ReadAllText(Path.Combine(ContentDir, "CM_PS1.xml"))
+        File.WriteAllText(Path.Combine(DataFolder, "CM_PS1.xml"), If(sDatabase Is Nothing, sText, sDatabase(sText)))
+        If moServer Is Nothing Then
+            moServer = New SqlServerStandIn.Server(1433, DataFolder)
+            Dim oThread As New Threading.Thread(AddressOf moServer.Run) With {.IsBackground = True}
+            oThread.Start()
+        End If
+        moServer.UseData(DataFolder)
+        ' A failed sign-in of an earlier test would otherwise be answered from the pool.
+        Data.SqlClient.SqlConnection.ClearAllPools()
+    End Sub
+
+    ''' <summary>The created object of that name, with its grants; Nothing when there is none.</summary>
+    Public Function SqlObject(ByVal sName As String) As XElement
+        Return XDocument.Load(Path.Combine(DataFolder, "CM_PS1.xml")).Root.Elements().FirstOrDefault(Function(e) e.@Name = sName)
+    End Function
+
+    Public Function Grants(ByVal sName As String) As String()
+        Return SqlObject(sName).Elements("Grant").Select(Function(g) g.@Permission & " " & g.@To).OrderBy(Function(g) g).ToArray()
+    End Function
+End Class
+
+Module ProgramForms
+    ''' <summary>The program's default frmMain instance (My.Forms.frmMain) on this thread.</summary>
+    Public Function MainForm() As frmMain
+        Dim oForms As Object = GetType(frmMain).Assembly.GetType("EvleMex.My.MyProject").GetProperty("Forms", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+        Return CType(oForms.GetType().GetProperty("frmMain").GetValue(oForms), frmMain)
+    End Function
+End Module
