@@ -41,13 +41,14 @@ Partial Module ReportsModule
         GetLogFilePath()
         'Write intro into log file
         AddIntroToLogFile()
+        'Get path of XML file, if that fails, then assume same as app
+        GetDirectoryPath()
         'Read the Command line to identify if there is an XMLfile in command line (i.e. The commandline would have "/XML=EvleMex.xml")
         If CStr(ReadCommandLine("/XML")) = "True" Then
             'Read the filename from command line
             gsXMLFile = ReadXMLFilename("XML")
         Else
-            'Get path of XML file, if that fails, then assume same as app
-            GetDirectoryPath()
+            gsXMLFile = gsDir & "\EvleMex.xml"
             'Does file exist at the default location, if not, use startup path.
             If (Not File.Exists(gsXMLFile) = True) Then
                 'Get path of XMl file same as startup Applicaiton path

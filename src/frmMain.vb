@@ -641,11 +641,11 @@ Public Class frmMain
                     End If
                     childNode = childNode.NextNode
                 Next
-                ' Uncategorized reports are childless top-level nodes, so their bare name is added
-                ' without "=*".
+                ' Uncategorized reports are childless top-level nodes named by the report, added
+                ' as "N/A=*Report".
                 If Node.GetNodeCount(False) = 0 Then
                     'Add Category to list
-                    gsReports.Add(sReportCategory)
+                    gsReports.Add("N/A=*" & sReportCategory)
                 End If
             End If
         Next

@@ -5,15 +5,16 @@
 Public Class PublishTests
 
     Private ReadOnly moSite As ReportServerSite
+    Private ReadOnly moSql As SqlServerSite
 
     Public Sub New()
         TestSite.Prepare()
         CollectAllInfoRequired()
-        gsXMLFile = Path.Combine(ContentDir, "EvleMex.xml")
+        gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
         ReadNewXMLFileFormat()
-        gsDir = ContentDir
+        gsDir = TestSite.InstallDir
         moSite = New ReportServerSite()
-        Call New SqlServerSite() ' the site database too: Install reaches it first
+        moSql = New SqlServerSite() ' the site database too: Install reaches it first
         ' The state the wizard's pages leave for Install: options, reporting point, folder, reports.
         gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False
         gbCreatePackage = False

@@ -7,9 +7,9 @@ Public Class SqlTests
     Private Sub Prepare(Optional ByVal sDatabase As Func(Of String, String) = Nothing)
         TestSite.Prepare()
         CollectAllInfoRequired()
-        gsXMLFile = Path.Combine(ContentDir, "EvleMex.xml")
+        gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
         ReadNewXMLFileFormat()
-        gsDir = ContentDir
+        gsDir = TestSite.InstallDir
         moSql = New SqlServerSite(sDatabase)
         moReports = New ReportServerSite()
         gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False

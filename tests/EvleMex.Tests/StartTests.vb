@@ -5,7 +5,7 @@ Public Class StartTests
     Public Sub Main_OnSiteServer_LogsIntroReadsXmlDiscoversSiteAndOpensLicencePage()
         TestSite.Prepare()
         gsCompanyName = ""
-        gsXMLFile = Path.Combine(ContentDir, "EvleMex.xml")
+        gsXMLFile = Nothing
         Dim bLicencePage As Boolean
         Using New FormWatcher(Function(f)
                                   If TypeOf f IsNot frmMain OrElse Not CType(f, frmMain).pnl0.Visible Then Return False
@@ -21,7 +21,8 @@ Public Class StartTests
         Assert.Contains("Custom Report Setup", sLog)
         Assert.Contains("Current User: " & Environment.UserName, sLog)
         Assert.Contains("OS (WMI)): ", sLog)
-        Assert.Contains("4 reports, 5 SQL objects, 1 Power BI reports", sLog)
+        ' Without /XML the file is the one in the install folder.
+        Assert.Contains("XML file " & TestSite.InstallDir & "\EvleMex.xml (version 1.0): 4 reports, 5 SQL objects, 1 Power BI reports", sLog)
         Assert.Contains("This is a SMS Server", sLog)
         Assert.Contains("Site Code: PS1", sLog)
         Assert.True(gbSiteServer)

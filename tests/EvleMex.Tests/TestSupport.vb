@@ -36,6 +36,14 @@ Module TestSupport
         End Try
     End Function
 
+    Public Function CallOn(ByVal oTarget As Object, ByVal sName As String, ParamArray args() As Object) As Object
+        Try
+            Return oTarget.GetType().GetMethod(sName, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance).Invoke(oTarget, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+
     Public Function GetPrivate(ByVal oType As Type, ByVal sName As String) As Object
         Return oType.GetField(sName, BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
     End Function
@@ -60,19 +68,31 @@ Module TestSite
         End Get
     End Property
 
+    Public ReadOnly Property InstallDir As String
+        Get
+            Return Path.Combine(msRoot, "install")
+        End Get
+    End Property
+
     ''' <summary>Lays out a fresh site; sSiteData edits the stand-in's site data text.</summary>
     Public Sub Prepare(Optional ByVal iType As Integer = 1, Optional ByVal sSiteData As Func(Of String, String) = Nothing)
         If msRoot Is Nothing Then
             msRoot = NewScratchDir()
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(msRoot, "registry"))
             SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Installation Directory", Path.Combine(msRoot, "site"))
-            SetRegistry("SOFTWARE\Ralrato\Custom_Setup", "File_Location", ContentDir)
+            SetRegistry("SOFTWARE\Ralrato\Custom_Setup", "File_Location", InstallDir)
             SetRegistry("SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties", "Local SMS Path", Path.Combine(msRoot, "client") & "/")
             SetRegistry("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", "Version", "15.0")
         End If
         SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Type", iType)
-        For Each sDir In {"site", "client"}
+        For Each sDir In {"site", "client", "install"}
             If Directory.Exists(Path.Combine(msRoot, sDir)) Then Directory.Delete(Path.Combine(msRoot, sDir), True)
+        Next
+        ' The install folder: what the build lays beside EvleMex.exe.
+        For Each sFile In {"EvleMex.xml", "RDL", "MOF", "bin", "Power BI"}.SelectMany(Function(f) If(File.Exists(Path.Combine(ContentDir, f)), {Path.Combine(ContentDir, f)}, Directory.GetFiles(Path.Combine(ContentDir, f), "*", SearchOption.AllDirectories)))
+            Dim sTarget As String = Path.Combine(InstallDir, sFile.Substring(ContentDir.Length + 1))
+            Directory.CreateDirectory(Path.GetDirectoryName(sTarget))
+            File.Copy(sFile, sTarget)
         Next
         Dim sHinv As String = Path.Combine(msRoot, "site", "inboxes", "clifiles.src", "hinv")
         Directory.CreateDirectory(sHinv)
@@ -182,7 +202,7 @@ Module UiThread
         oThread.SetApartmentState(Threading.ApartmentState.STA)
         oThread.Start()
         oThread.Join()
-        If oError IsNot Nothing Then Throw New Exception(oError.Message, oError)
+        If oError IsNot Nothing Then Throw New Exception(oError.Message & oError.StackTrace, oError)
     End Sub
 End Module
 
