@@ -8,23 +8,9 @@ Public Class PublishTests
     Private ReadOnly moSql As SqlServerSite
 
     Public Sub New()
-        TestSite.Prepare()
-        CollectAllInfoRequired()
-        gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
-        ReadNewXMLFileFormat()
-        gsDir = TestSite.InstallDir
-        moSite = New ReportServerSite()
         moSql = New SqlServerSite() ' the site database too: Install reaches it first
-        ' The state the wizard's pages leave for Install: options, reporting point, folder, reports.
-        gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False
-        gbCreatePackage = False
-        gbCreateReports = True
-        gbCreateFolder = True
-        gsSRSConnect = {ReportServerSite.Url}
-        gsSRSFolder = "ConfigMgr_PS1"
-        gsParentFolder = "Ralrato Custom Reports"
-        gsReports.Clear()
-        gbError = False
+        moSite = New ReportServerSite()
+        InstallState.Prepare()
     End Sub
 
     Private Function Item(ByVal sPath As String) As XElement

@@ -5,22 +5,9 @@ Public Class SqlTests
     Private moReports As ReportServerSite
 
     Private Sub Prepare(Optional ByVal sDatabase As Func(Of String, String) = Nothing)
-        TestSite.Prepare()
-        CollectAllInfoRequired()
-        gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
-        ReadNewXMLFileFormat()
-        gsDir = TestSite.InstallDir
         moSql = New SqlServerSite(sDatabase)
         moReports = New ReportServerSite()
-        gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False
-        gbCreatePackage = False
-        gbCreateReports = True
-        gbCreateFolder = True
-        gsSRSConnect = {ReportServerSite.Url}
-        gsSRSFolder = "ConfigMgr_PS1"
-        gsParentFolder = "Ralrato Custom Reports"
-        gsReports.Clear()
-        gsCompanyName = ""
+        InstallState.Prepare()
         CType(GetPrivate(GetType(ReportsModule), "maReportsNeedingData"), ArrayList).Clear()
     End Sub
 

@@ -277,3 +277,28 @@ Module ProgramForms
         Return CType(oForms.GetType().GetProperty("frmMain").GetValue(oForms), frmMain)
     End Function
 End Module
+
+Module InstallState
+    ''' <summary>
+    ''' A fresh site, discovered and read as the wizard's load does, and the state its pages leave
+    ''' for Install: reports chosen (none yet) on the reporting point's custom folder, no MOF or
+    ''' package work.
+    ''' </summary>
+    Public Sub Prepare()
+        TestSite.Prepare()
+        CollectAllInfoRequired()
+        gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
+        ReadNewXMLFileFormat()
+        gsDir = TestSite.InstallDir
+        gsCompanyName = ""
+        gbSMS = False : gbConfig = False : gbMOFEditRequired = False : gbEditMOF = False
+        gbCreatePackage = False
+        gbCreateReports = True
+        gbCreateFolder = True
+        gsSRSConnect = {ReportServerSite.Url}
+        gsSRSFolder = "ConfigMgr_PS1"
+        gsParentFolder = "Ralrato Custom Reports"
+        gsReports.Clear()
+        gbError = False
+    End Sub
+End Module
