@@ -52,7 +52,7 @@ regvalues() { # key path, then name type value triples
     echo "</values>"; } > "$dir/values.xml"
 }
 regvalues "software/microsoft/sms/setup" "Type" int 1 "Installation Directory" string "$run/site"
-regvalues "software/ralrato/custom_setup" "File_Location" string "$run/install"
+regvalues "software/ralrato/custom_setup" "File_Location" string "$run/install/"
 regvalues "software/microsoft/sms/client/configuration/client properties" "Local SMS Path" string "$run/client/"
 regvalues "software/microsoft/microsoft sql server/pbirs" "Version" string "15.0"
 

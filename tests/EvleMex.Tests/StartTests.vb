@@ -22,7 +22,7 @@ Public Class StartTests
         Assert.Contains("Current User: " & Environment.UserName, sLog)
         Assert.Contains("OS (WMI)): ", sLog)
         ' Without /XML the file is the one in the install folder.
-        Assert.Contains("XML file " & TestSite.InstallDir & "\EvleMex.xml (version 1.0): 4 reports, 5 SQL objects, 1 Power BI reports", sLog)
+        Assert.Contains("XML file " & TestSite.InstallDir & "/\EvleMex.xml (version 1.0): 4 reports, 5 SQL objects, 1 Power BI reports", sLog)
         Assert.Contains("This is a SMS Server", sLog)
         Assert.Contains("Site Code: PS1", sLog)
         Assert.True(gbSiteServer)

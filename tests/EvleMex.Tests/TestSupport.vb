@@ -80,7 +80,7 @@ Module TestSite
             msRoot = NewScratchDir()
             Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(msRoot, "registry"))
             SetRegistry("SOFTWARE\Microsoft\SMS\Setup", "Installation Directory", Path.Combine(msRoot, "site"))
-            SetRegistry("SOFTWARE\Ralrato\Custom_Setup", "File_Location", InstallDir)
+            SetRegistry("SOFTWARE\Ralrato\Custom_Setup", "File_Location", InstallDir & "/")
             SetRegistry("SOFTWARE\Microsoft\SMS\Client\Configuration\Client Properties", "Local SMS Path", Path.Combine(msRoot, "client") & "/")
             SetRegistry("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", "Version", "15.0")
         End If

@@ -14,7 +14,7 @@ Public Class WizardTests
         gsCompanyName = ""
         gsLicenseKey = ""
         gsXMLFile = Path.Combine(TestSite.InstallDir, "EvleMex.xml")
-        gsDir = TestSite.InstallDir
+        GetDirectoryPath()
         gsReports.Clear()
         gbError = False
         ' As in a fresh process: no statement has run yet.
@@ -158,6 +158,7 @@ Public Class WizardTests
         Assert.Contains("Ralrato PowerShell - Start", File.ReadAllText(Path.Combine(TestSite.Root, "site", "inboxes", "clifiles.src", "hinv", "Configuration.mof")))
         Dim oPackage As XElement = SiteInstances("SMS_Package").Single()
         Assert.Equal("PS100001", oPackage.@PackageID)
+        Assert.Equal(TestSite.InstallDir & "/bin", oPackage.@PkgSourcePath)
         Assert.Equal("PS100001", SiteInstances("SMS_Program").Single().@PackageID)
         Assert.Contains("Package ID: PS100001", LogText())
         Dim sClientConfig As String = File.ReadAllText(Path.Combine(TestSite.InstallDir, "bin", "EWR5-Computer.exe.Config"))
