@@ -16,7 +16,6 @@ Namespace SmsProviderStandIn
 
     Public Class SecuritySettings
         Public Property AuthenticationLevel As Integer
-        Public Property ImpersonationLevel As Integer
     End Class
 
     ''' <summary>Stand-in for the scripting network object (ProgId WScript.NetWork).</summary>
@@ -143,7 +142,7 @@ Namespace SmsProviderStandIn
                 Case "METHODS_"
                     result = New WmiMethod With {.InParameters = NewClass("__PARAMETERS", moServices)}
                 Case "PATH_"
-                    result = New WmiPath With {.Path = If(moServices Is Nothing, ClassName, moServices.Path(ClassName)), .[Class] = ClassName}
+                    result = New WmiPath With {.Path = If(moServices Is Nothing, ClassName, moServices.Path(ClassName))}
                 Case Else
                     If args.Length > 0 Then Return False
                     result = GetProperty(sName)
@@ -171,6 +170,5 @@ Namespace SmsProviderStandIn
 
     Public Class WmiPath
         Public Property Path As String
-        Public Property [Class] As String
     End Class
 End Namespace

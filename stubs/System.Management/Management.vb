@@ -9,8 +9,6 @@ Namespace Global.System.Management
     ' ImportInventoryReport hands the MOF buffer to the SMS Provider stand-in, which keeps it.
 
     Public Enum ManagementStatus
-        NoError = 0
-        Failed = &H80041001
         NotFound = &H80041002
         InvalidClass = &H80041010
     End Enum
