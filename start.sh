@@ -26,6 +26,7 @@ if [ "${1:-}" = "--in-netns" ]; then
   [ $# -gt 0 ] || set -- "/XML\"${xml//\//\\}\""
   display=(); [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
   "${display[@]}" mono EvleMex.exe "$@"
+  exit
 fi
 
 cd "$here"
