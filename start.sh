@@ -12,6 +12,8 @@ set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run="${EVLEMEX_RUN:-$here/run}"
 export MONO_REGISTRY_PATH="$run/registry" EVLEMEX_SITE_DATA="$run/site.xml" MONO_IOMAP=all
+# Windows' own font, as Mono has none (stubs/Desktop/fonts.conf).
+export FONTCONFIG_FILE="$here/stubs/Desktop/fonts.conf"
 
 if [ "${1:-}" = "--in-netns" ]; then
   shift

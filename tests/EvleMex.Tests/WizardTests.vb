@@ -91,6 +91,20 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub Pages_BackNextCancelAndFinish_LieInsideTheForm()
+        UiThread.Run(Sub()
+                         Dim f As frmMain = OpenBehindLicence()
+                         Dim Inside = Function(b As Button) f.ClientRectangle.Contains(f.RectangleToClient(b.RectangleToScreen(b.ClientRectangle)))
+                         For Each b In {f.cmdBack1, f.cmdNext1, f.cmdCancel1}
+                             Assert.True(Inside(b), b.Name)
+                         Next
+                         f.LoadComplete()
+                         Assert.True(Inside(f.cmdFinish), f.cmdFinish.Name)
+                         f.Close()
+                     End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ReportingPointPage_OnCM07_ListsTheServerAndNeedsOneChecked()
         TestSite.Prepare(sSiteData:=Function(s) s.Replace("5.00.8790.1000", "4.00.6487.2000"))
         Using oWatcher As New FormWatcher()
