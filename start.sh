@@ -12,12 +12,12 @@ set -euo pipefail
 here=$(cd "$(dirname "$0")" && pwd)
 run="${EVLEMEX_RUN:-$here/run}"
 export MONO_REGISTRY_PATH="$run/registry" EVLEMEX_SITE_DATA="$run/site.xml" MONO_IOMAP=all
-# Windows' own font, as Mono has none (stubs/Desktop/fonts.conf).
-export FONTCONFIG_FILE="$here/stubs/Desktop/fonts.conf"
 
 if [ "${1:-}" = "--in-netns" ]; then
   shift
   ip link set lo up
+  # Windows' own font, as Mono has none, and the desktop's file associations (stubs/Desktop).
+  export FONTCONFIG_FILE="$here/stubs/Desktop/fonts.conf" XDG_DATA_HOME="$here/stubs/Desktop" XDG_CONFIG_HOME="$here/stubs/Desktop"
   trap 'kill $(jobs -p) 2> /dev/null' EXIT
   mono "$run/stubs/ReportServer.exe" --data "$run/reportserver" --site PS1 > "$run/reportserver.log" 2>&1 &
   mono "$run/stubs/SqlServer.exe" --data "$run/sqlserver" > "$run/sqlserver.log" 2>&1 &

@@ -105,6 +105,38 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub CompletionPage_OpenLogFile_HandsTheLogToTheDesktop_AndStaysOpen()
+        ' The desktop's association: the log's types open in an entry that records what it was given.
+        Dim sDesktop As String = NewScratchDir()
+        Dim sOpened As String = Path.Combine(sDesktop, "opened.txt")
+        File.WriteAllText(Path.Combine(sDesktop, "record.sh"), "echo ""$1"" > " & sOpened & vbLf)
+        Directory.CreateDirectory(Path.Combine(sDesktop, "applications"))
+        File.WriteAllText(Path.Combine(sDesktop, "applications", "record.desktop"), String.Join(vbLf, "[Desktop Entry]", "Type=Application", "Name=Record",
+                          "Exec=sh " & Path.Combine(sDesktop, "record.sh") & " %f", "MimeType=text/plain;text/x-log;", ""))
+        File.WriteAllText(Path.Combine(sDesktop, "mimeapps.list"), String.Join(vbLf, "[Default Applications]", "text/plain=record.desktop", "text/x-log=record.desktop", ""))
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", sDesktop)
+        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", sDesktop)
+        ' The log where the program puts it: <Local SMS Path>logs\EvleMex.log.
+        GetLogFilePath()
+        AddLine("Install completed.", 1)
+        Dim bOpen As Boolean
+        UiThread.Run(Sub()
+                         Dim f As frmMain = OpenBehindLicence()
+                         f.LoadComplete()
+                         f.cmdOpen.PerformClick()
+                         bOpen = f.Visible AndAlso f.pnl5.Visible
+                         f.Close()
+                     End Sub)
+
+        Assert.True(bOpen)
+        For i = 1 To 100
+            If File.Exists(sOpened) AndAlso File.ReadAllText(sOpened) <> "" Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Assert.Equal(Path.Combine(TestSite.Root, "client", "logs", "EvleMex.log"), File.ReadAllText(sOpened).Trim())
+    End Sub
+
+    <Fact>
     Public Sub ReportingPointPage_OnCM07_ListsTheServerAndNeedsOneChecked()
         TestSite.Prepare(sSiteData:=Function(s) s.Replace("5.00.8790.1000", "4.00.6487.2000"))
         Using oWatcher As New FormWatcher()
