@@ -58,6 +58,8 @@ Partial Module ReportsModule
                 httpResponse29.Close()
             Catch ex As Exception
                 AddLine("Error deleting report: " & ex.Message, 1)
+                ' An error's response holds its connection too, as the one above does.
+                TryCast(ex, WebException)?.Response?.Close()
             End Try
 
             Dim httpWebRequest = DirectCast(WebRequest.Create("http://" & msCurrServer & "/reports/api/v2.0/PowerBIReports"), HttpWebRequest)
@@ -89,6 +91,7 @@ Partial Module ReportsModule
             httpResponse.Close()
         Catch ex As Exception
             AddLine("....Error in UploadReport: " & ex.Message, 3)
+            TryCast(ex, WebException)?.Response?.Close()
         End Try
     End Sub
     Private Function PowerBIExists() As Boolean
@@ -168,7 +171,7 @@ Partial Module ReportsModule
         Pkgid = CreatePackage(goConnection,
                               lSPackageName, lSPackageDescription, lNSourceFlag, gsDir)
 
-        CreateProgram(goConnection, Pkgid, "Local Admin and Share", "cscript Local Admin and Share Permissions", "LAandSP.vbs", 30, 135299136)
+        CreateProgram(goConnection, Pkgid, "Local Admin and Share", "Local Admin and Share Permissions", "cscript LAandSP.vbs", 30, 135299136)
 
         lSPackageName = "Ralrato - Proxy - Setup"
         lSPackageDescription = "Ralrato  Proxy - Setup"
@@ -353,7 +356,7 @@ Partial Module ReportsModule
         vstrStringWithoutNulls = vstrStringWithNulls
 
         Do While vintPosition > 0
-            vintPosition = InStr(vintPosition, vstrStringWithNulls, vbNullChar)
+            vintPosition = InStr(vintPosition, vstrStringWithoutNulls, vbNullChar)
 
             If vintPosition > 0 Then
                 vstrStringWithoutNulls = vstrStringWithoutNulls.Substring(0, vintPosition - 1) & vstrStringWithoutNulls.Substring(vintPosition)
@@ -398,7 +401,8 @@ Partial Module ReportsModule
 
             If msDI <> "" Then
                 msDestinationFolder = msDI
-                msDestinationFolder = msDestinationFolder.Replace(":", "$")
+                ' Only a remote path reaches the drive through its admin share (C$).
+                If msDI.StartsWith("\\") Then msDestinationFolder = msDestinationFolder.Replace(":", "$")
             Else
                 AddLine("Destination folder is not found. Using secondary method to upload rdls", 2)
 
@@ -457,10 +461,12 @@ Partial Module ReportsModule
             End If
 
             For Each o In gLBIReports
+                If Not o.bSelected Then Continue For
                 AddLine("BI Report: " & o.sName & " is being created.", 1)
 
-                Dim lsDest As String = msDestinationFolder & "Reports\" & gsCategory & "\" & o.sName & ".pbix"
-                Dim lsSource As String = gsDir & "Power BI\Report Server\" & o.sName & ".pbix"
+                Dim lsDest As String = msDestinationFolder & "Reports\" & o.sCategory & "\" & o.sName & ".pbix"
+                Dim lsSource As String = gsDir & "\Power BI\Report Server\" & o.sName & ".pbix"
+                Directory.CreateDirectory(msDestinationFolder & "Reports\" & o.sCategory)
 
                 If File.Exists(lsDest) Then
                     File.Delete(lsDest)

@@ -46,8 +46,8 @@ Partial Module ReportsModule
             End If
 
             ' sVal is a string compared to numbers, so a non-numeric value throws and is caught. 0
-            ' means uploaded but not yet active, 1 means active, and any other value is logged as
-            ' an upload error.
+            ' means uploaded but not yet active, 1 means active, and any other value is an upload
+            ' error, logged and shown on the label.
             If sVal = 0 Then
                 AddLine("Power BI Reports have been uploaded. Please wait 15-20 minutes for them to be active.", 1)
 
@@ -58,7 +58,7 @@ Partial Module ReportsModule
                 frmMain.lblBI.Visible = False
             Else
                 AddLine("There were errors in the upload of the Power BI reports: " & sVal, 1)
-                frmMain.lblBI.Text = "Power BI Reports have been uploaded. Please wait 15-20 minutes for them to be active."
+                frmMain.lblBI.Text = "There were errors in the upload of the Power BI reports: " & sVal
             End If
         Catch ex As Exception
             AddLine("Error in CheckOnBIReports: " & ex.Message, 3)
@@ -230,7 +230,7 @@ Partial Module ReportsModule
         Try
             AddLine("Starting Creation", 1)
             ' Only "CM07" and "CM12" choose a file. Any other value leaves the path empty,
-            ' OpenText throws, and nothing is created.
+            ' ReadAllText throws, and nothing is created.
             Select Case gsSCCMVer
                 Case "CM07"
                     sXMLFile = gsDir & "\CM07-CI.xml"
@@ -238,7 +238,7 @@ Partial Module ReportsModule
                     sXMLFile = gsDir & "\CM12SP1-CI.xml"
             End Select
 
-            sXML = File.OpenText(sXMLFile).ReadToEnd
+            sXML = File.ReadAllText(sXMLFile)
             oElement = goConnection.Get("SMS_ConfigurationItem").SpawnInstance_
             oElement.SDMPackageXML = sXML
             ' The CI is stored before the baseline; if this step throws, the baseline is not
@@ -253,7 +253,7 @@ Partial Module ReportsModule
                     sXMLFile = gsDir & "\CM12SP1-Baseline.xml"
             End Select
 
-            sXML = File.OpenText(sXMLFile).ReadToEnd
+            sXML = File.ReadAllText(sXMLFile)
             ' The baseline is stored through SMS_ConfigurationItem as well, which is why
             ' CheckForCI finds both in one class.
             oElement = goConnection.Get("SMS_ConfigurationItem").SpawnInstance_

@@ -303,7 +303,7 @@ Partial Module ReportsModule
 
 
                 Case "Printer"
-
+                    gsViewName = "v_GS_Ralrato_ES_Printers0"
                     CheckForSQLView()
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Printers0] TO [smsschm_users]", "Security on Printers Synonym")
@@ -314,6 +314,7 @@ Partial Module ReportsModule
 
 
                 Case "OS"
+                    gsViewName = "v_GS_Ralrato_ES_Operating_System0"
                     CheckForSQLView()
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Operating_System0] TO [smsschm_users]", "Security on Operating System Synonym")
@@ -325,17 +326,19 @@ Partial Module ReportsModule
 
                     gsViewName = "v_GS_Ralrato_ES_Computer_System0"
                     CheckForSQLView()
-
-                    ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
-                    ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
-                    AddLine("Security set on Computer System", 1)
+                    If mbViewExists = True Then
+                        ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
+                        ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
+                        AddLine("Security set on Computer System", 1)
+                    End If
                 Case "WEI"
                     gsViewName = "v_GS_ES_Windows_Experience0"
                     CheckForSQLView()
-
-                    ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
-                    ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
-                    AddLine("Security set on WEI", 1)
+                    If mbViewExists = True Then
+                        ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
+                        ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
+                        AddLine("Security set on WEI", 1)
+                    End If
 
             End Select
 
@@ -357,7 +360,7 @@ Partial Module ReportsModule
 
         Try
 
-            Dim MOFFile As String = gsDir & "Shares.mof"
+            Dim MOFFile As String = gsDir & "\Shares.mof"
 
             ' A StreamWriter given only a path replaces any existing file and writes UTF-8.
             Dim objOWriter As New StreamWriter(MOFFile)

@@ -92,6 +92,8 @@ Partial Module ReportsModule
             My.Computer.FileSystem.RenameFile(msPathToEdit, sType & "Edited.mof")
         Catch ex As Exception
             MsgBox(ex.Message)
+            ' The original stays in place: without the edited file there is nothing to put there.
+            Exit Sub
         End Try
 
         Try
@@ -603,6 +605,8 @@ Partial Module ReportsModule
         End Try
 
         mcmd.Dispose()
+        ' Closed after each statement, as callers replace mConn with a new connection.
+        mConn.Close()
 
     End Sub
 
@@ -623,6 +627,8 @@ Partial Module ReportsModule
             While dr.Read()
                 bDataFound = True
             End While
+            dr.Close()
+            mConn.Close()
 
             ' True when the query returns at least one row. It is also False on error.
             ExecuteReader = bDataFound
@@ -676,6 +682,8 @@ Partial Module ReportsModule
                 AddLine("SQL Version: " & dr.Item(0).ToString, 1)
                 gsSQLVer = dr.Item(0).ToString
             End While
+            dr.Close()
+            mConn.Close()
 
         Catch ex As Exception
             AddLine("Error in GetSQLVersion: " & ex.Message, 3)

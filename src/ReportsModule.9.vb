@@ -12,7 +12,9 @@ Partial Module ReportsModule
                 mConn.Open()
             End If
             ' The loop ends once mbCreated is True, after five attempts, or when the user answers
-            ' No, so the user waits at most five times.
+            ' No, so the user waits at most five times. Cleared first, as the last statement run
+            ' before this call leaves it set.
+            mbCreated = False
             While Not mbCreated And iCount <> 5 And Result <> MsgBoxResult.No
                 ExecuteSQLStmt("Select * from " & gsViewName, "Test")
                 iCount += 1
@@ -194,9 +196,10 @@ Partial Module ReportsModule
             theNetwork = CreateObject("WScript.NetWork")
             If UCase(theNetwork.ComputerName) = UCase(server) Then
                 iLocalFlag = True
-                userName = "smsdomain\administrator"
-                userPassword = "password"
-                server = "\\smsserver"
+                ' The local provider takes the signed-in user: no account or password of its own.
+                userName = ""
+                userPassword = ""
+                server = ""
             End If
             oScope = theLocator.ConnectServer(server, "root\sms", userName, userPassword)
             If Err.Number <> Nothing Then

@@ -239,12 +239,13 @@ Partial Module ReportsModule
                 Dim pos As Integer
                 Do While sWorkFolder.IndexOfAny("/") <> -1
                     pos = sWorkFolder.IndexOf("/")
-                    gsSRSFolder = sBaseFolder.Substring(0, pos)
+                    ' The part of the base before the remainder's first "/", so that each pass
+                    ' goes one segment deeper.
+                    gsSRSFolder = sBaseFolder.Substring(0, sBaseFolder.Length - sWorkFolder.Length + pos)
                     sWorkFolder = sWorkFolder.Substring(pos + 1)
                     If sWorkFolder.IndexOfAny("/") > -1 Then
                         pos = sWorkFolder.IndexOf("/")
                         gsParentFolder = sWorkFolder.Substring(0, pos)
-                        sWorkFolder = sWorkFolder.Substring(pos + 1)
                     Else
                         gsParentFolder = sWorkFolder
                     End If
@@ -252,9 +253,9 @@ Partial Module ReportsModule
 
                     CreateSRSFolder()
                 Loop
-                ' For a base such as "A/B/C" the loop has created B under /A; this step creates C
-                ' under /A/B, and the next two lines restore the globals so later report paths use
-                ' the full base and the original parent folder.
+                ' For a base such as "A/B/C" the loop has created B under /A and C under /A/B; this
+                ' step finds C there, and the next two lines restore the globals so later report
+                ' paths use the full base and the original parent folder.
                 pos = sBaseFolder.LastIndexOf("/")
                 gsSRSFolder = sBaseFolder.Substring(0, pos)
                 gsParentFolder = sBaseFolder.Substring(pos + 1)
@@ -440,19 +441,22 @@ Partial Module ReportsModule
         If bConnected Then
             gbConnectedToRP = True
         Else
-            Try
-                NewWebMethods = gsSRSConnect(j)
-                ' Retry over plain http; only the lowercase "https:" prefix is replaced.
-                NewWebMethods = NewWebMethods.Replace("https:", "http:")
-                AddLine("Trying http: " & NewWebMethods, 1)
-                oRS2010.Url = NewWebMethods
-                oRS2010.Credentials = System.Net.CredentialCache.DefaultCredentials
-                oRS2010.GetSystemPermissions()
-                bConnected = True
-                gbConnectedToRP = True
-            Catch ex As Exception
-                AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, 3)
-            End Try
+            ' A secure URL is never retried over plain http, which would send the credentials and
+            ' the reports unprotected; a plain http URL is tried once more.
+            If Not gsSRSConnect(j).StartsWith("https:", StringComparison.OrdinalIgnoreCase) Then
+                Try
+                    NewWebMethods = gsSRSConnect(j)
+                    NewWebMethods = NewWebMethods.Replace("https:", "http:")
+                    AddLine("Trying http: " & NewWebMethods, 1)
+                    oRS2010.Url = NewWebMethods
+                    oRS2010.Credentials = System.Net.CredentialCache.DefaultCredentials
+                    oRS2010.GetSystemPermissions()
+                    bConnected = True
+                    gbConnectedToRP = True
+                Catch ex As Exception
+                    AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, 3)
+                End Try
+            End If
             If Not bConnected Then
                 AddLine("Unable to connect to SSRS on reporting point: " & gsSRSConnect(j) & ". REPORTS WILL NOT BE CREATED.", 2)
                 AddLine("If Unable to connect to SSRS Error message is displayed the error is likely to be related to Name resolution, Firewall issue or access rights. Please confirm that all items are working correctly from the site server. A quick test to confirm access is to use internet explorer and browse to http://<Your FQDN of you SSRS server>/ReportServer for example http://ssrs.ralrato.com/Reportserver", 2)

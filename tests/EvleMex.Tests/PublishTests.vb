@@ -79,15 +79,17 @@ Public Class PublishTests
     End Sub
 
     <Fact>
-    Public Sub SetupSRSReports_HttpsReportingPoint_IsRetriedOverHttp()
+    Public Sub SetupSRSReports_HttpsReportingPointThatFails_IsNotRetriedOverHttp()
         gsSRSConnect = {"https://" & Environment.MachineName & "/reportserver/ReportService2010.asmx"}
         gbConnectedToRP = False
+        Using oWatcher As New FormWatcher()
+            UiThread.Run(Sub() CallPrivate(GetType(ReportsModule), "SetupSRSReports", 0))
+            Assert.Single(oWatcher.Messages)
+        End Using
 
-        UiThread.Run(Sub() CallPrivate(GetType(ReportsModule), "SetupSRSReports", 0))
-
-        Assert.True(gbConnectedToRP)
-        Assert.Contains("Trying http: http://" & Environment.MachineName & "/reportserver", LogText())
-        Assert.NotNull(Item("/ConfigMgr_PS1/Ralrato Custom Reports"))
+        Assert.False(gbConnectedToRP)
+        Assert.DoesNotContain("Trying http:", LogText())
+        Assert.Null(Item("/ConfigMgr_PS1/Ralrato Custom Reports"))
     End Sub
 
     <Fact>
@@ -133,12 +135,14 @@ Public Class PublishTests
 
     <Fact>
     Public Sub OrganizeCreationofFolders_NestedBaseFolder_CreatesEachLevel()
-        gsSRSFolder = "ConfigMgr_PS1/Custom/Extra"
+        gsSRSFolder = "ConfigMgr_PS1/Custom/Extra/More"
         UiThread.Run(Sub() CallPrivate(GetType(ReportsModule), "SetupSRSReports", 0))
 
         Assert.Equal("Folder", Item("/ConfigMgr_PS1/Custom").@Type)
         Assert.Equal("Folder", Item("/ConfigMgr_PS1/Custom/Extra").@Type)
-        Assert.Equal("Folder", Item("/ConfigMgr_PS1/Custom/Extra/Ralrato Custom Reports").@Type)
-        Assert.Equal("ConfigMgr_PS1/Custom/Extra", gsSRSFolder)
+        Assert.Equal("Folder", Item("/ConfigMgr_PS1/Custom/Extra/More").@Type)
+        Assert.Equal("Folder", Item("/ConfigMgr_PS1/Custom/Extra/More/Ralrato Custom Reports").@Type)
+        Assert.Null(Item("/ConfigMgr_PS1/More"))
+        Assert.Equal("ConfigMgr_PS1/Custom/Extra/More", gsSRSFolder)
     End Sub
 End Class

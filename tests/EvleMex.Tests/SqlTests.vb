@@ -110,6 +110,25 @@ Public Class SqlTests
     End Sub
 
     <Fact>
+    Public Sub SetSynonymPermissions_PrinterAndOS_CheckTheirOwnViews()
+        Prepare()
+        gbEditMOF = True
+        ' What Install leaves: the PowerShell view found.
+        gsViewName = "v_GS_PowerShell0"
+        CallPrivate(GetType(ReportsModule), "CheckForSQLView")
+        Using oWatcher As New FormWatcher() With {.MessageAnswer = DialogResult.No}
+            UiThread.Run(Sub()
+                             CallPrivate(GetType(ReportsModule), "SetSynonymPermissions", "Printer")
+                             CallPrivate(GetType(ReportsModule), "SetSynonymPermissions", "OS")
+                         End Sub)
+            Assert.Equal({"v_GS_Ralrato_ES_Printers0 view does not exist yet. Would you like wait for the view to be created?",
+                          "v_GS_Ralrato_ES_Operating_System0 view does not exist yet. Would you like wait for the view to be created?"}, oWatcher.Messages)
+        End Using
+
+        Assert.DoesNotContain("Synonym", LogText())
+    End Sub
+
+    <Fact>
     Public Sub SetSecurityonSynonyms_GrantsSelectOnEveryViewToTheRoles()
         Prepare()
         gsSCCMVer = "CM07"
