@@ -486,7 +486,7 @@ Partial Module ReportsModule
         AddLine("Baseline Mof file written", 1)
         UploadMOFFile(lsFile)
 
-        SetSynonymPermissions(lsFile)
+        SetSynonymPermissions("Baseline")
 
     End Sub
 
@@ -550,7 +550,7 @@ Partial Module ReportsModule
         AddLine("Computer System Mof file written", 1)
         UploadMOFFile(lsFile)
 
-        SetSynonymPermissions(lsFile)
+        SetSynonymPermissions("CS")
 
     End Sub
 
@@ -560,7 +560,7 @@ Partial Module ReportsModule
     ''' </summary>
     Private Sub Write2012WEIEdit()
 
-        Dim lsFile As String = gsDir & "WEI.mof"
+        Dim lsFile As String = gsDir & "\WEI.mof"
 
         Dim objWriter As New IO.StreamWriter(lsFile)
 

@@ -274,7 +274,7 @@ Partial Module ReportsModule
 
             sw.WriteLine("// Ralrato - Start Ralrato IIS (v6)")
             sw.WriteLine("//----------------------------------------------------")
-            sw.WriteLine("#pragma deleteclass(""IIS 6"",NOFAIL)")
+            sw.WriteLine("#pragma deleteclass(""IIsWebVirtualDirSetting"",NOFAIL)")
             ' SMS_Namespace (False) with a Namespace qualifier points this class at the
             ' MicrosoftIISv2 namespace. The backslashes halve as in VolumesMOFEdit. The IIS 7
             ' block does the same for WebAdministration.
@@ -292,7 +292,7 @@ Partial Module ReportsModule
 
             sw.WriteLine("// Ralrato - Start Ralrato IIS (v7)")
             sw.WriteLine("//----------------------------------------------------")
-            sw.WriteLine("#pragma deleteclass(""IIS 7"",NOFAIL)")
+            sw.WriteLine("#pragma deleteclass(""VirtualDirectory"",NOFAIL)")
             sw.WriteLine("[SMS_Report(TRUE), SMS_Group_Name(""IIS 7""), SMS_Class_ID(""Ralrato|IIS 7|1.0""), SMS_Namespace  (False), Namespace (""\\\\\\\\localhost\\\\root\\\\WebAdministration"")]")
             sw.WriteLine("")
             sw.WriteLine("Class VirtualDirectory : SMS_Class_Template")
@@ -392,10 +392,11 @@ Partial Module ReportsModule
             AfterStr = "  " & AfterStr
             ' The last "[" before the group name opens the header's qualifier list. If that list
             ' contains SMS_Report, everything from the "[" up to the group name is replaced by a
-            ' header that reports TRUE. The two characters before the "[" are not kept.
+            ' header that reports TRUE. What stands before the "[" is kept, so a second run leaves
+            ' the file as the first one did.
             Dim FindPrev As Integer = BeforeStr.LastIndexOf("[")
             Dim FindAfter As String = BeforeStr.Substring(FindPrev)
-            Dim BeforeStrTwo As String = BeforeStr.Substring(0, FindPrev - 2)
+            Dim BeforeStrTwo As String = BeforeStr.Substring(0, FindPrev)
             If InStr(FindAfter, "SMS_Report") Then
                 FindAfter = "[ SMS_Report     (TRUE)," & vbNewLine
                 FindAfter.TrimStart()

@@ -35,7 +35,7 @@ Partial Module ReportsModule
             objectWriter.WriteLine("")
             objectWriter.WriteLine("[SMS_Report(TRUE), SMS_Group_Name(""Share Permissions - Ralrato""), SMS_Class_ID(""Ralrato|Share_Permissions|1.0"")]")
             objectWriter.WriteLine("")
-            objectWriter.WriteLine("class ES_SharePerms")
+            objectWriter.WriteLine("class ES_SharePerms : SMS_Class_Template")
             objectWriter.WriteLine("{")
             objectWriter.WriteLine("[SMS_Report(TRUE),key]" + Chr(9) + "uint32 Counter;")
             objectWriter.WriteLine("[SMS_Report(TRUE)]" + Chr(9) + "boolean Allowed;")
