@@ -310,8 +310,9 @@ Public Class frmMain
         End If
 
         ' Reloaded from the text box before RemoveFolder splits it. Because of that, going Back
-        ' and pressing Next again splits the full path, not an already-trimmed one.
-        gsSRSFolder = txtSRSFolder.Text
+        ' and pressing Next again splits the full path, not an already-trimmed one. A name
+        ' without "/" is a folder in the base folder.
+        gsSRSFolder = If(txtSRSFolder.Text.Contains("/"), txtSRSFolder.Text, gsSRSFolder & "/" & txtSRSFolder.Text)
         gsPort = txtPort.Text
 
         'continue
@@ -370,6 +371,8 @@ Public Class frmMain
     End Sub
     Private Sub LoadBI()
         WriteBIReports()
+        ' Cleared first, so a page loaded again checks its new tree too.
+        chkSelectAllBI.Checked = False
         chkSelectAllBI.Checked = True
     End Sub
 
@@ -436,15 +439,15 @@ Public Class frmMain
         pnl5.Visible = False
         pnl0.Visible = False
         pnl1.Visible = False
-        pnl2.Visible = False
+        pnl3.Visible = False
         pnl4.Visible = False
         pnl7.Visible = False
 
-        pnl3.Left = 3
-        pnl3.Top = 12
-        pnl3.Height = 400
-        pnl3.Width = 600
-        pnl3.Visible = True
+        pnl2.Left = 3
+        pnl2.Top = 12
+        pnl2.Height = 400
+        pnl2.Width = 600
+        pnl2.Visible = True
     End Sub
 
     Private Sub cmdNext7_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNext7.Click
@@ -464,7 +467,7 @@ Public Class frmMain
                             i += 1
                             If report.sName = childNode.Text And report.sCategory = sCategory Then
                                 report.bSelected = True
-                                gLBIReports.Insert(i, report)
+                                gLBIReports(i - 1) = report
                                 Exit For
                             End If
                         Next
@@ -537,6 +540,7 @@ Public Class frmMain
 
     Private Sub LoadReports()
         WriteCategories()
+        chkSelectAll.Checked = False
         chkSelectAll.Checked = True
     End Sub
 
@@ -642,8 +646,8 @@ Public Class frmMain
                     childNode = childNode.NextNode
                 Next
                 ' Uncategorized reports are childless top-level nodes named by the report, added
-                ' as "N/A=*Report".
-                If Node.GetNodeCount(False) = 0 Then
+                ' as "N/A=*Report" when checked.
+                If Node.GetNodeCount(False) = 0 And Node.Checked Then
                     'Add Category to list
                     gsReports.Add("N/A=*" & sReportCategory)
                 End If
@@ -772,7 +776,7 @@ Public Class frmMain
             ' Only the remaining gap is stepped, through IncrementProgress, so the shared counter
             ' stays in step with the bar.
             iProgress = prgBar.Maximum - prgBar.Value
-            If iProgress > 1 Then
+            If iProgress > 0 Then
                 For j As Integer = 1 To iProgress
                     IncrementProgress()
                 Next

@@ -217,6 +217,33 @@ Public Class WizardTests
     End Sub
 
     <Fact>
+    Public Sub Wizard_FolderWithoutSlashBackFromPowerBIAndUncheckedReport_InstallAsChosen()
+        Dim chosen() As Object = Nothing
+        UiThread.Run(Sub()
+                         Dim f As frmMain = OpenBehindLicence()
+                         f.cmdNext1.PerformClick()
+                         f.txtSRSFolder.Text = "Custom Reports"
+                         f.cmdNext2.PerformClick()
+                         Assert.True(f.pnl7.Visible)
+                         f.cmdBack7.PerformClick()
+                         Assert.True(f.pnl2.Visible)
+                         Assert.False(f.pnl3.Visible)
+                         f.cmdNext2.PerformClick()
+                         f.cmdNext7.PerformClick()
+                         Assert.True(gLBIReports.Single().bSelected)
+                         ' The uncategorized report, unchecked.
+                         f.tvReports.Nodes(2).Checked = False
+                         f.cmdNext3.PerformClick()
+                         chosen = gsReports.ToArray()
+                         f.Close()
+                     End Sub)
+
+        Assert.Equal({"Ralrato Custom Reports=*Computers by OS", "Hardware - General=*Disk Space"}, chosen)
+        Assert.Equal("Folder", moReports.Catalog.Find("/ConfigMgr_PS1/Custom Reports").@Type)
+        Assert.Null(moSql.SqlObject("ES_CollectionMembers"))
+    End Sub
+
+    <Fact>
     Public Sub WriteConfigMOFs_SecondRun_KeepsOneBlockAndTakesTheNextBackupName()
         Dim sHinv As String = Path.Combine(TestSite.Root, "site", "inboxes", "clifiles.src", "hinv")
         gsSMSDefMof = Path.Combine(sHinv, "configuration.mof")
