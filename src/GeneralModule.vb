@@ -42,6 +42,8 @@ Module GeneralModule
             sThisChar = sCommandLine.Substring(i, 1)
             If sThisChar = "/" Then
                 bQuoteStart = True
+                ' A new switch name starts here, after a switch that had no quoted value.
+                If Not bQuoteStop Then sValue = ""
             ElseIf sThisChar = ChrW(34) And bQuoteStart Then
                 ' Only the wanted switch moves on to collecting its value; any other name is
                 ' dropped at its quote.
@@ -154,14 +156,14 @@ Module GeneralModule
     End Sub
 
     ''' <summary>
-    ''' Logs to the client's Local SMS Path, otherwise to the temp folder. The key is opened for
-    ''' writing.
+    ''' Logs to the client's Local SMS Path, otherwise to the temp folder. The key is only read,
+    ''' which needs no rights beyond a user's.
     ''' </summary>
     Public Sub GetLogFilePath()
         Dim localKey As RegistryKey
         Dim KeyPath As String = "Software\\Microsoft\\SMS\\Client\\Configuration\\Client Properties"
 
-        localKey = Registry.LocalMachine.OpenSubKey(KeyPath, True)
+        localKey = Registry.LocalMachine.OpenSubKey(KeyPath)
         If Not localKey Is Nothing Then
             ' The registry value must end in a backslash; a missing value leaves the relative path
             ' logs\EvleMex.log.

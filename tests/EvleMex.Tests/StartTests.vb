@@ -48,6 +48,24 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub Main_SwitchWithoutValueBeforeXml_ReadsTheXmlFileNamed()
+        TestSite.Prepare(iType:=0)
+        Dim sXml As String = Path.Combine(NewScratchDir(), "Reports.xml")
+        File.Copy(Path.Combine(ContentDir, "EvleMex.xml"), sXml)
+        ' Written as on Windows (the reader ends a value at "/"), its quotes kept for the program.
+        sXml = sXml.Replace("/", "\")
+        Using oProgram As Diagnostics.Process = Diagnostics.Process.Start(New Diagnostics.ProcessStartInfo("mono", "EvleMex.exe /Q '/XML""" & sXml & """'") With {.WorkingDirectory = ContentDir, .UseShellExecute = False})
+            For i = 1 To 300
+                If LogText().Contains("Not a SMS site Server") Then Exit For
+                Threading.Thread.Sleep(100)
+            Next
+            oProgram.Kill()
+        End Using
+
+        Assert.Contains("XML file " & sXml & " (version 1.0): 4 reports", LogText())
+    End Sub
+
+    <Fact>
     Public Sub VerifySiteServer_Type8_IsACas()
         TestSite.Prepare(iType:=8)
         VerifySiteServer()
