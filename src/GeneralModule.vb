@@ -188,7 +188,7 @@ Module GeneralModule
         Catch ex As Exception
             ' The temp path must be set first, or this AddLine would hit the same denied path.
             Call FindTempDirectory()
-            AddLine("Current User does not have permissions to Local SMS Path.", 1)
+            AddLine("Current User does not have permissions to Local SMS Path.", enumLogType.Information)
             'the current used does not have permissions on the logs folder
         End Try
 
@@ -221,17 +221,17 @@ Module GeneralModule
     Public Sub AddIntroToLogFile()
         Dim sUser As String = GetCurrentUser()
 
-        AddLine("::::::::::::::::::::::::::::::::::", 1)
-        AddLine("Custom Report Setup", 1)
-        AddLine("Writen by Ralrato Inc.", 1)
-        AddLine(" ", 1)
-        AddLine("Date: " & Now, 1)
-        AddLine("Current User: " & sUser, 1)
+        AddLine("::::::::::::::::::::::::::::::::::", enumLogType.Information)
+        AddLine("Custom Report Setup", enumLogType.Information)
+        AddLine("Writen by Ralrato Inc.", enumLogType.Information)
+        AddLine(" ", enumLogType.Information)
+        AddLine("Date: " & Now, enumLogType.Information)
+        AddLine("Current User: " & sUser, enumLogType.Information)
 
         sUser = My.Computer.Name
-        AddLine("Computer Name: " & sUser, 1)
+        AddLine("Computer Name: " & sUser, enumLogType.Information)
         ' Environment.Version is the CLR version, not the Windows version.
-        AddLine("OS (Enviroment): " & Environment.Version.ToString, 1)
+        AddLine("OS (Enviroment): " & Environment.Version.ToString, enumLogType.Information)
 
         Call GetWMIOS()
 
@@ -247,8 +247,8 @@ Module GeneralModule
         For Each wmiInstance In wmiSearcher.Get
             sOS = wmiInstance.Item("name").ToString
             sVersion = wmiInstance.Item("version").ToString
-            AddLine("OS (WMI)): " & sOS, 1)
-            AddLine("OS version: " & sVersion, 1)
+            AddLine("OS (WMI)): " & sOS, enumLogType.Information)
+            AddLine("OS version: " & sVersion, enumLogType.Information)
         Next
 
     End Sub
@@ -347,7 +347,7 @@ Module GeneralModule
 
                 gbCreateFolder = True
                 gsFolderName = gsListofReports(i).sCategory
-                AddLine("gsFolderName: " & gsFolderName, 1)
+                AddLine("gsFolderName: " & gsFolderName, enumLogType.Information)
                 ' The first matching report decides gsFolderName; later categories are ignored.
                 Exit Sub
             End If
@@ -389,14 +389,14 @@ Module GeneralModule
             gbSiteServer = False
             gbCAS = False
             If iType = "1" Then
-                AddLine("This is a SMS Server", 1)
+                AddLine("This is a SMS Server", enumLogType.Information)
                 gbSiteServer = True
             ElseIf iType = "8" Then
-                AddLine("This is a CAS", 1)
+                AddLine("This is a CAS", enumLogType.Information)
                 gbCAS = True
             Else
                 MsgBox("The setup must be run on a Configuration Management Site Server", MsgBoxStyle.Exclamation, "Enhanced Report Setup")
-                AddLine("Not a SMS site Server", 3)
+                AddLine("Not a SMS site Server", enumLogType.Error)
                 ' Application.Exit returns to the caller, so code after VerifySiteServer still
                 ' runs.
                 Application.Exit()
@@ -404,7 +404,7 @@ Module GeneralModule
 
         Catch ex As Exception
             MsgBox("The setup must be run on a Configuration Management Site Server", MsgBoxStyle.Exclamation, "Enhanced Report Setup")
-            AddLine("Not a SMS site Server", 3)
+            AddLine("Not a SMS site Server", enumLogType.Error)
             Application.Exit()
         End Try
 

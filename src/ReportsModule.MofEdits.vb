@@ -47,9 +47,9 @@ Partial Module ReportsModule
             objectWriter.WriteLine("// Ralrato - End Share Permissions")
             objectWriter.Flush()
             objectWriter.Close()
-            AddLine("LocalAdminEdit complete.", 1)
+            AddLine("LocalAdminEdit complete.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in AddLocalAdminEdit.", 3)
+            AddLine("Error handler triggered in AddLocalAdminEdit.", enumLogType.Error)
         End Try
 
 
@@ -86,9 +86,9 @@ Partial Module ReportsModule
             objectWriter.WriteLine("")
             objectWriter.Flush()
             objectWriter.Close()
-            AddLine("SQL 2008 Edit complete.", 1)
+            AddLine("SQL 2008 Edit complete.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in SQL 2008 Edit.", 3)
+            AddLine("Error handler triggered in SQL 2008 Edit.", enumLogType.Error)
         End Try
 
     End Sub
@@ -130,12 +130,12 @@ Partial Module ReportsModule
             objectWriter.Flush()
             objectWriter.Close()
         Catch ex As Exception
-            AddLine("Error handler triggered in CSMOFEdit.", 3)
+            AddLine("Error handler triggered in CSMOFEdit.", enumLogType.Error)
         End Try
 
         ' Logged after the Try, so it appears even when the handler above ran. A skipped edit
         ' exits before reaching it.
-        AddLine("End CS MOF edit.", 1)
+        AddLine("End CS MOF edit.", enumLogType.Information)
 
     End Sub
 
@@ -146,7 +146,7 @@ Partial Module ReportsModule
         FILE_NAME = msPathToEdit
         Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
         Try
-            AddLine("Starting Shares Edit", 1)
+            AddLine("Starting Shares Edit", enumLogType.Information)
             objectWriter.WriteLine("")
             objectWriter.WriteLine("// Ralrato - Start Ralrato Shares ")
             objectWriter.WriteLine("//----------------------------------------------------")
@@ -167,17 +167,17 @@ Partial Module ReportsModule
 
             objectWriter.Flush()
             objectWriter.Close()
-            AddLine("Finished Shares Edit", 1)
+            AddLine("Finished Shares Edit", enumLogType.Information)
 
         Catch ex As Exception
-            AddLine("Error handler triggered in ShareMOFEdit.", 3)
+            AddLine("Error handler triggered in ShareMOFEdit.", enumLogType.Error)
         End Try
 
     End Sub
 
     Private Sub WEIMOFEdit2007()
         ' Logged before the duplicate check, so it appears even when the edit is skipped.
-        AddLine("Start WEI MOF edit.", 1)
+        AddLine("Start WEI MOF edit.", enumLogType.Information)
         If CheckMOFforEdit("class ES_WEI") Then Exit Sub
         Dim FILE_NAME As String
         FILE_NAME = msPathToEdit
@@ -205,7 +205,7 @@ Partial Module ReportsModule
         objectWriter.WriteLine("//End Windows Experience Index")
         objectWriter.Flush()
         objectWriter.Close()
-        AddLine("Windows Experience Index MOF Edit complete.", 1)
+        AddLine("Windows Experience Index MOF Edit complete.", enumLogType.Information)
 
     End Sub
     ''' <summary>
@@ -220,7 +220,7 @@ Partial Module ReportsModule
                 ' Under CM07 a missing sms_def.mof stops the run before Configuration.mof is
                 ' touched.
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
 
@@ -261,7 +261,7 @@ Partial Module ReportsModule
                 WriteCSEdit()
             End If
         Catch ex As Exception
-            AddLine("Error handler triggered in EditSMSDefMOF: " & ex.Message, 3)
+            AddLine("Error handler triggered in EditSMSDefMOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub ServiceMOFEdit()
@@ -281,7 +281,7 @@ Partial Module ReportsModule
             msPath = sInstallDir & "\inboxes\clifiles.src\hinv\sms_def.mof"
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     ' The Configuration.mof edit above has already run and is not undone when the
                     ' run stops here.
                     Exit Sub
@@ -302,7 +302,7 @@ Partial Module ReportsModule
 
 
         Catch ex As Exception
-            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, 3)
+            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 
@@ -313,7 +313,7 @@ Partial Module ReportsModule
         msPath = sInstallDir & "\inboxes\clifiles.src\hinv\sms_def.mof"
         If gsSCCMVer = "CM07" Then
             If My.Computer.FileSystem.FileExists(msPath) = False Then
-                AddLine("sms_def.mof could not be found", 3)
+                AddLine("sms_def.mof could not be found", enumLogType.Error)
                 Exit Sub
             End If
             msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -335,7 +335,7 @@ Partial Module ReportsModule
             ' Unlike the other entry procedures, this one has no version check and always edits
             ' sms_def.mof.
             If My.Computer.FileSystem.FileExists(msPath) = False Then
-                AddLine("sms_def.mof could not be found", 3)
+                AddLine("sms_def.mof could not be found", enumLogType.Error)
                 Exit Sub
             End If
             msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -344,9 +344,9 @@ Partial Module ReportsModule
             BackupMOF("sms_defBackup")
             SQL2005Edit()
             RenameMOF("sms_def")
-            AddLine("Completed SQL 2005 MOF Edit", 1)
+            AddLine("Completed SQL 2005 MOF Edit", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in AddSQL2005MOFEdit.", 3)
+            AddLine("Error handler triggered in AddSQL2005MOFEdit.", enumLogType.Error)
         End Try
 
     End Sub
@@ -360,7 +360,7 @@ Partial Module ReportsModule
         msPath = sInstallDir & "\inboxes\clifiles.src\hinv\sms_def.mof"
         If gsSCCMVer = "CM07" Then
             If My.Computer.FileSystem.FileExists(msPath) = False Then
-                AddLine("sms_def.mof could not be found", 3)
+                AddLine("sms_def.mof could not be found", enumLogType.Error)
                 Exit Sub
             End If
             'Replace SQL2008 extension with Ralrato version
@@ -414,7 +414,7 @@ Partial Module ReportsModule
 
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
                 msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -434,7 +434,7 @@ Partial Module ReportsModule
             End If
 
         Catch ex As Exception
-            AddLine("Error handler triggered in EditMOF: " & ex.Message, 3)
+            AddLine("Error handler triggered in EditMOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 
@@ -461,7 +461,7 @@ Partial Module ReportsModule
 
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
                 msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -482,7 +482,7 @@ Partial Module ReportsModule
                 SetSynonymPermissions("SQL")
             End If
         Catch ex As Exception
-            AddLine("Error handler triggered in EditMOF: " & ex.Message, 3)
+            AddLine("Error handler triggered in EditMOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub AddPrinterMOFEdit()
@@ -501,7 +501,7 @@ Partial Module ReportsModule
 
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
                 msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -517,7 +517,7 @@ Partial Module ReportsModule
 
 
         Catch ex As Exception
-            AddLine("Error handler triggered in AddPrinterMOFEdit: " & ex.Message, 3)
+            AddLine("Error handler triggered in AddPrinterMOFEdit: " & ex.Message, enumLogType.Error)
 
         End Try
     End Sub
@@ -537,7 +537,7 @@ Partial Module ReportsModule
             msPath = sInstallDir & "\inboxes\clifiles.src\hinv\sms_def.mof"
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
 
@@ -555,7 +555,7 @@ Partial Module ReportsModule
 
 
         Catch ex As Exception
-            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, 3)
+            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, enumLogType.Error)
 
         End Try
     End Sub
@@ -575,7 +575,7 @@ Partial Module ReportsModule
             msPath = sInstallDir & "\inboxes\clifiles.src\hinv\sms_def.mof"
             If gsSCCMVer = "CM07" Then
                 If My.Computer.FileSystem.FileExists(msPath) = False Then
-                    AddLine("sms_def.mof could not be found", 3)
+                    AddLine("sms_def.mof could not be found", enumLogType.Error)
                     Exit Sub
                 End If
                 msPathEdited = My.Computer.FileSystem.GetParentPath(msPath)
@@ -591,7 +591,7 @@ Partial Module ReportsModule
 
 
         Catch ex As Exception
-            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, 3)
+            AddLine("Error handler triggered in ShareMOFEdit: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -599,7 +599,7 @@ Partial Module ReportsModule
 
     Private Sub UploadMOFEdit(ByVal sFile As String)
         Try
-            AddLine("Uploading MOF file: " & sFile, 1)
+            AddLine("Uploading MOF file: " & sFile, enumLogType.Information)
             ' The whole file is read into one string and sent as a single buffer. A missing or
             ' unreadable file lands in the handler below.
             Dim sMOFContents As String = My.Computer.FileSystem.ReadAllText(sFile)
@@ -617,12 +617,12 @@ Partial Module ReportsModule
             ' below.
             Dim dRes As UInteger = objMOFizer.InvokeMethod("ImportInventoryReport", pMOFizer, Nothing).Item("StatusCode")
             If dRes = 0 Then
-                AddLine(sFile & " MOF File was imported", 1)
+                AddLine(sFile & " MOF File was imported", enumLogType.Information)
             Else
-                AddLine(sFile & " MOF file was not imported.", 3)
+                AddLine(sFile & " MOF file was not imported.", enumLogType.Error)
             End If
         Catch ex As Exception
-            AddLine("Error in Importing: " & sFile & ". " & ex.Message, 2)
+            AddLine("Error in Importing: " & sFile & ". " & ex.Message, enumLogType.Warning)
         End Try
     End Sub
 

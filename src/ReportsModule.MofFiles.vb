@@ -49,7 +49,7 @@ Partial Module ReportsModule
         ' run after this.
         myFile.Close()
 
-        AddLine("IIS (v7) Mof file written", 1)
+        AddLine("IIS (v7) Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -82,7 +82,7 @@ Partial Module ReportsModule
         myFile.WriteLine("") 'so ends our mof
         myFile.Close()
 
-        AddLine("IIS (v6) Mof file written", 1)
+        AddLine("IIS (v6) Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -113,7 +113,7 @@ Partial Module ReportsModule
         myFile.WriteLine("") 'so ends our mof
         myFile.Close()
 
-        AddLine("SQLdbs Mof file written", 1)
+        AddLine("SQLdbs Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -143,7 +143,7 @@ Partial Module ReportsModule
 
         myFile.Close()
 
-        AddLine("SQL2000 Mof file written", 1)
+        AddLine("SQL2000 Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -183,7 +183,7 @@ Partial Module ReportsModule
 
         myFile.Close()
 
-        AddLine("SQL2008 Mof file written", 1)
+        AddLine("SQL2008 Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -224,11 +224,11 @@ Partial Module ReportsModule
 
             myFile.Close()
 
-            AddLine("SQL2012 Mof file written", 1)
+            AddLine("SQL2012 Mof file written", enumLogType.Information)
             UploadMOFFile(lsFile)
 
         Catch ex As Exception
-            AddLine("Error in WriteSql2012MOF: " & ex.Message, 3)
+            AddLine("Error in WriteSql2012MOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 
@@ -262,11 +262,11 @@ Partial Module ReportsModule
 
             myFile.Close()
 
-            AddLine("SQL2014 Mof file written", 1)
+            AddLine("SQL2014 Mof file written", enumLogType.Information)
             UploadMOFFile(lsFile)
 
         Catch ex As Exception
-            AddLine("Error in WriteSql2014MOF: " & ex.Message, 3)
+            AddLine("Error in WriteSql2014MOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 
@@ -299,7 +299,7 @@ Partial Module ReportsModule
 
         myFile.Close()
 
-        AddLine("SQL2005 Mof file written", 1)
+        AddLine("SQL2005 Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -339,7 +339,7 @@ Partial Module ReportsModule
         myFile.WriteLine("") 'so ends our mof
         myFile.Close()
 
-        AddLine("PackageINV Mof file written", 1)
+        AddLine("PackageINV Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
         ' lsFile is reused for the second path. The first upload has already run with the old
@@ -373,7 +373,7 @@ Partial Module ReportsModule
         myFile64.WriteLine("") 'so ends our mof
         myFile64.Close()
 
-        AddLine("PackageINV64 Mof file written", 1)
+        AddLine("PackageINV64 Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -414,7 +414,7 @@ Partial Module ReportsModule
         myFile.WriteLine("") 'so ends our mof
         myFile.Close()
 
-        AddLine("MDT Mof file written", 1)
+        AddLine("MDT Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -446,7 +446,7 @@ Partial Module ReportsModule
 
         objWriter.Close()
 
-        AddLine("Services Mof file written", 1)
+        AddLine("Services Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
         SetSynonymPermissions(lsFile)
@@ -463,7 +463,7 @@ Partial Module ReportsModule
 
         Dim objWriter As New System.IO.StreamWriter(lsFile)
         ' This is logged before anything is written, so it appears even if a later write fails.
-        AddLine("Write Baseline MOF Edit: " & lsFile, 1)
+        AddLine("Write Baseline MOF Edit: " & lsFile, enumLogType.Information)
 
         'Local Group Members
         objWriter.WriteLine("")
@@ -483,7 +483,7 @@ Partial Module ReportsModule
 
         objWriter.Close()
 
-        AddLine("Baseline Mof file written", 1)
+        AddLine("Baseline Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
         SetSynonymPermissions("Baseline")
@@ -514,7 +514,7 @@ Partial Module ReportsModule
 
         objWriter.Close()
 
-        AddLine("Printer Mof file written", 1)
+        AddLine("Printer Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
     End Sub
@@ -547,7 +547,7 @@ Partial Module ReportsModule
 
         objWriter.Close()
 
-        AddLine("Computer System Mof file written", 1)
+        AddLine("Computer System Mof file written", enumLogType.Information)
         UploadMOFFile(lsFile)
 
         SetSynonymPermissions("CS")
@@ -592,7 +592,7 @@ Partial Module ReportsModule
         objWriter.Close()
         UploadMOFFile(lsFile)
 
-        AddLine("WEI Mof file written", 1)
+        AddLine("WEI Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -607,7 +607,7 @@ Partial Module ReportsModule
         'We need to fully extract the Configuration.mof, edit and reassemble.
         'We will lose the Device Client Agent class for Configuration MOF but we still have the CORInventory class so we can collect that as well
 
-        AddLine("Editing Configuration MOF", 1)
+        AddLine("Editing Configuration MOF", enumLogType.Information)
 
         ' gsSMSDefMof supplies only the folder, and all three paths are siblings in it. For
         ' example, if gsSMSDefMof is C:\X\sms_def.mof, msPath becomes C:\X\Configuration.mof.
@@ -665,12 +665,12 @@ Partial Module ReportsModule
                 oRead.Close()
                 MyFile.Close()
 
-                AddLine("Config MOF updated", 1)
+                AddLine("Config MOF updated", enumLogType.Information)
 
             Catch eX As Exception
                 ' Errors are logged at level 3 and swallowed, so WriteConfigMOFs still goes on to
                 ' RenameMOF afterwards.
-                AddLine("Error Integer WriteMOFFromFile: " & eX.Message, 3)
+                AddLine("Error Integer WriteMOFFromFile: " & eX.Message, enumLogType.Error)
             End Try
         End If
     End Sub

@@ -14,7 +14,7 @@ Imports Microsoft.Win32
 Partial Module ReportsModule
     Private Const wbemFlagReturnImmediately As Integer = &H10
     Private Sub CreateBIReports()
-        AddLine("Upload Power BI Reports", 1)
+        AddLine("Upload Power BI Reports", enumLogType.Information)
         Dim lInt As Integer
         Dim lIntNumSrvs = gsSRSConnect.Count - 1
         For lInt = 0 To lIntNumSrvs
@@ -31,7 +31,7 @@ Partial Module ReportsModule
     End Sub
     Private Sub CreatePowerBIReports()
         Dim lInt As Integer = -1
-        AddLine("Upload Power BI Reports", 1)
+        AddLine("Upload Power BI Reports", enumLogType.Information)
         For Each o In gLBIReports
             gsCategory = o.sCategory
             lInt += 1
@@ -46,7 +46,7 @@ Partial Module ReportsModule
     End Sub
     Private Sub UploadReport(sReportName As String, sReportFolder As String)
         Try
-            AddLine("....Uploading: " & sReportName, 1)
+            AddLine("....Uploading: " & sReportName, enumLogType.Information)
             frmMain.IncrementProgress()
             Try
                 Dim httpWebRequest29 = DirectCast(WebRequest.Create("http://" & msCurrServer &
@@ -57,7 +57,7 @@ Partial Module ReportsModule
                 Dim httpResponse29 = DirectCast(httpWebRequest29.GetResponse(), HttpWebResponse)
                 httpResponse29.Close()
             Catch ex As Exception
-                AddLine("Error deleting report: " & ex.Message, 1)
+                AddLine("Error deleting report: " & ex.Message, enumLogType.Information)
                 ' An error's response holds its connection too, as the one above does.
                 TryCast(ex, WebException)?.Response?.Close()
             End Try
@@ -87,10 +87,10 @@ Partial Module ReportsModule
 
             Dim httpResponse = DirectCast(httpWebRequest.GetResponse(), HttpWebResponse)
 
-            AddLine("....Status Code: " & httpResponse.StatusCode.ToString(), 1)
+            AddLine("....Status Code: " & httpResponse.StatusCode.ToString(), enumLogType.Information)
             httpResponse.Close()
         Catch ex As Exception
-            AddLine("....Error in UploadReport: " & ex.Message, 3)
+            AddLine("....Error in UploadReport: " & ex.Message, enumLogType.Error)
             TryCast(ex, WebException)?.Response?.Close()
         End Try
     End Sub
@@ -103,7 +103,7 @@ Partial Module ReportsModule
                 Dim otherKey As RegistryKey = regKeyCloud.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
                 If otherKey IsNot Nothing Then
-                    AddLine("Power BI exists on: " & msCurrServer, 1)
+                    AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                     lReturnValue = True
                     Return lReturnValue
                 Else
@@ -112,20 +112,20 @@ Partial Module ReportsModule
 
                     If otherKey2 IsNot Nothing Then
 
-                        AddLine("Power BI exists on: " & msCurrServer, 1)
+                        AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                         lReturnValue = True
                         Return lReturnValue
 
                     End If
                 End If
-                AddLine("Power BI does not exist on: " & msCurrServer, 1)
+                AddLine("Power BI does not exist on: " & msCurrServer, enumLogType.Information)
                 lReturnValue = False
             Else
                 Dim regKeyCloud As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry32)
                 Dim otherKey As RegistryKey = regKeyCloud.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
                 If otherKey IsNot Nothing Then
-                    AddLine("Power BI exists on: " & msCurrServer, 1)
+                    AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                     lReturnValue = True
                     Return lReturnValue
                 Else
@@ -134,17 +134,17 @@ Partial Module ReportsModule
 
                     If otherKey2 IsNot Nothing Then
 
-                        AddLine("Power BI exists on: " & msCurrServer, 1)
+                        AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                         lReturnValue = True
                         Return lReturnValue
 
                     End If
                 End If
-                AddLine("Power BI does not exist on: " & msCurrServer, 1)
+                AddLine("Power BI does not exist on: " & msCurrServer, enumLogType.Information)
                 lReturnValue = False
             End If
         Catch ex As Exception
-            AddLine("Error in PowerBIExists: " & ex.Message, 3)
+            AddLine("Error in PowerBIExists: " & ex.Message, enumLogType.Error)
             lReturnValue = False
         End Try
         Return lReturnValue
@@ -155,9 +155,9 @@ Partial Module ReportsModule
             msCurrServer = msCurrServer.Substring(lIntInstancePosStart + 2)
             lIntInstancePosStart = msCurrServer.IndexOf("/")
             msCurrServer = msCurrServer.Substring(0, lIntInstancePosStart)
-            AddLine("Destination Server: " & msCurrServer, 1)
+            AddLine("Destination Server: " & msCurrServer, enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error in GetDestinationServerName:  " & ex.Message, 3)
+            AddLine("Error in GetDestinationServerName:  " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -251,7 +251,7 @@ Partial Module ReportsModule
             oPackage.priority = 2
             oPackage.Sharetype = 1
             oPackage.Put_()
-            AddLine("Completed Packaging", 1)
+            AddLine("Completed Packaging", enumLogType.Information)
 
             sQuery = "Select * from sms_package where Name = '" + Replace(Replace(newPackageName, "\", "\\"), "'", "\'") + "' " & "and Description ='" + Replace(Replace(newPackageDescription + " - Created: " + sDate, "\", "\\"), "'", "\'") + "'"
 
@@ -259,10 +259,10 @@ Partial Module ReportsModule
                 oPackageID = oPackages.PackageID
             Next
 
-            AddLine("Package ID: " + oPackages.PackageID, 1)
+            AddLine("Package ID: " + oPackages.PackageID, enumLogType.Information)
 
         Catch ex As Exception
-            AddLine("Error handler triggered in CreatePackage: " & ex.Message, 3)
+            AddLine("Error handler triggered in CreatePackage: " & ex.Message, enumLogType.Error)
         End Try
 
         Return (oPackageID)
@@ -404,14 +404,14 @@ Partial Module ReportsModule
                 ' Only a remote path reaches the drive through its admin share (C$).
                 If msDI.StartsWith("\\") Then msDestinationFolder = msDestinationFolder.Replace(":", "$")
             Else
-                AddLine("Destination folder is not found. Using secondary method to upload rdls", 2)
+                AddLine("Destination folder is not found. Using secondary method to upload rdls", enumLogType.Warning)
 
 
             End If
 
-            AddLine(".....Destination Folder: " & msDestinationFolder, 1)
+            AddLine(".....Destination Folder: " & msDestinationFolder, enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error in FindDestinationFolder: " & ex.Message, 3)
+            AddLine("Error in FindDestinationFolder: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub UpdateRegistryKeyToPickUpBI()
@@ -423,12 +423,12 @@ Partial Module ReportsModule
                 regKeySDT = regKeySDT.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                 If regKeySDT IsNot Nothing Then
                     regKeySDT.SetValue("SRSInitializeState", 0, RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 32 local", 1)
+                    AddLine("Updated registry SRS value 32 local", enumLogType.Information)
                 Else
                     regKeySDT = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
                     regKeySDT = regKeySDT.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                     regKeySDT.SetValue("SRSInitializeState", 0, RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 64 local", 1)
+                    AddLine("Updated registry SRS value 64 local", enumLogType.Information)
 
                 End If
 
@@ -438,18 +438,18 @@ Partial Module ReportsModule
                 regKeySDT = regKeySDT.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                 If regKeySDT IsNot Nothing Then
                     regKeySDT.SetValue("SRSInitializeState", 0, RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 32 remote", 1)
+                    AddLine("Updated registry SRS value 32 remote", enumLogType.Information)
                 Else
                     regKeySDT = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry64)
 
                     regKeySDT = regKeySDT.OpenSubKey("SOFTWARE\Microsoft\SMS\SRSRP", True)
                     regKeySDT.SetValue("SRSInitializeState", 0, RegistryValueKind.DWord)
-                    AddLine("Updated registry SRS value 64 remote", 1)
+                    AddLine("Updated registry SRS value 64 remote", enumLogType.Information)
                 End If
             End If
 
         Catch ex As Exception
-            AddLine("Error in UpdateRegistryKeyToPickupBIs: " & ex.Message, 3)
+            AddLine("Error in UpdateRegistryKeyToPickupBIs: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub CopyBIReportsToDestinationFolder()
@@ -457,12 +457,12 @@ Partial Module ReportsModule
             'if destination folder does not exist then create it
             If Not Directory.Exists(msDestinationFolder & "Reports\" & "Ralrato Custom Reports") Then
                 Directory.CreateDirectory(msDestinationFolder & "Reports\" & "Ralrato Custom Reports")
-                AddLine("Ralrato Custom Reports directory successfully created.", 1)
+                AddLine("Ralrato Custom Reports directory successfully created.", enumLogType.Information)
             End If
 
             For Each o In gLBIReports
                 If Not o.bSelected Then Continue For
-                AddLine("BI Report: " & o.sName & " is being created.", 1)
+                AddLine("BI Report: " & o.sName & " is being created.", enumLogType.Information)
 
                 Dim lsDest As String = msDestinationFolder & "Reports\" & o.sCategory & "\" & o.sName & ".pbix"
                 Dim lsSource As String = gsDir & "\Power BI\Report Server\" & o.sName & ".pbix"
@@ -474,11 +474,11 @@ Partial Module ReportsModule
 
                 If File.Exists(lsSource) Then
                     File.Copy(lsSource, lsDest)
-                    AddLine("File: " & o.sName & " successfully copied", 1)
+                    AddLine("File: " & o.sName & " successfully copied", enumLogType.Information)
                 End If
             Next
         Catch ex As Exception
-            AddLine("Error in CopyBIReportsToDestinationFolder: " & ex.Message, 3)
+            AddLine("Error in CopyBIReportsToDestinationFolder: " & ex.Message, enumLogType.Error)
 
         End Try
 

@@ -38,7 +38,7 @@ Partial Module ReportsModule
         ofilestream.WriteLine("};")
         ofilestream.WriteLine("")
         ofilestream.Close()
-        AddLine("Pkg Mof file written", 1)
+        AddLine("Pkg Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -49,7 +49,7 @@ Partial Module ReportsModule
     Private Sub WriteSharePlusEdit()
         Dim sFile As String = GlobalVariables.gsDir & "\MOF\Share.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
-        AddLine("Write Share Edit", 1)
+        AddLine("Write Share Edit", enumLogType.Information)
         ofilestream.WriteLine("")
         ofilestream.WriteLine("// Ralrato - Start Ralrato Share")
         ofilestream.WriteLine("//----------------------------------------------------")
@@ -69,7 +69,7 @@ Partial Module ReportsModule
         ' The import reads the file from disk, so it must come after Close. Close flushes the
         ' writer's buffer, and importing before it could send a partial class.
         UploadMOFEdit(sFile)
-        AddLine("Share Mof file written", 1)
+        AddLine("Share Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -80,7 +80,7 @@ Partial Module ReportsModule
     Private Sub WriteSharePermissionEdit()
         Dim sFile As String = GlobalVariables.gsDir & "\MOF\SharePermission.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
-        AddLine("WriteSharePermissionEdit", 1)
+        AddLine("WriteSharePermissionEdit", enumLogType.Information)
         ofilestream.WriteLine("")
         ofilestream.WriteLine("// Ralrato - Start Ralrato SharePermission ")
         ofilestream.WriteLine("//----------------------------------------------------")
@@ -102,7 +102,7 @@ Partial Module ReportsModule
         ofilestream.WriteLine("")
         ofilestream.Close()
         UploadMOFEdit(sFile)
-        AddLine("Share Permission Mof file written", 1)
+        AddLine("Share Permission Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -134,7 +134,7 @@ Partial Module ReportsModule
         ofilestream.WriteLine("// Ralrato - End Ralrato LocalGroup")
         ofilestream.WriteLine("")
         ofilestream.Close()
-        AddLine("LocalGroup Mof file written", 1)
+        AddLine("LocalGroup Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -170,7 +170,7 @@ Partial Module ReportsModule
         ofilestream.WriteLine("// Ralrato - End Ralrato LocalUser")
         ofilestream.WriteLine("")
         ofilestream.Close()
-        AddLine("LocalUser Mof file written", 1)
+        AddLine("LocalUser Mof file written", enumLogType.Information)
 
     End Sub
 
@@ -205,11 +205,11 @@ Partial Module ReportsModule
             ofilestream.WriteLine("// Ralrato - End Ralrato.NET")
             ofilestream.WriteLine("")
             ofilestream.Close()
-            AddLine(".Net Mof file written", 1)
+            AddLine(".Net Mof file written", enumLogType.Information)
 
         Catch ex As System.Exception
             ' Write failures here are logged at level 3 and swallowed, so later steps still run.
-            AddLine("Error in WriteNETEdit: " & ex.Message, 3)
+            AddLine("Error in WriteNETEdit: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -248,11 +248,11 @@ Partial Module ReportsModule
             ofilestream.WriteLine("// Ralrato - End Ralrato Volume")
             ofilestream.WriteLine("")
             ofilestream.Close()
-            AddLine("Volumes Mof file written", 1)
+            AddLine("Volumes Mof file written", enumLogType.Information)
 
         Catch ex As System.Exception
             ' Failures are logged at level 3 and swallowed; a missing MOF folder ends up here.
-            AddLine("Error in WriteVolumesEdit: " & ex.Message, 3)
+            AddLine("Error in WriteVolumesEdit: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -294,7 +294,7 @@ Partial Module ReportsModule
             Dim sMOF As String
             ' The whole file is sent as one buffer. A missing file throws and is caught below.
             sMOF = My.Computer.FileSystem.ReadAllText(sFile)
-            AddLine("MOF File to be uploaded: " & sFile, 1)
+            AddLine("MOF File to be uploaded: " & sFile, enumLogType.Information)
             Dim spath As String
             ' msSiteCode must already hold the site code, because the provider namespace is per
             ' site. For example, site code ABC gives root\sms\site_ABC.
@@ -316,19 +316,19 @@ Partial Module ReportsModule
             ' into the Catch.
             oOutParams = oClassToImport.InvokeMethod("ImportInventoryReport", _
             objParams, Nothing)
-            AddLine("Invoke method occurred.", 1)
+            AddLine("Invoke method occurred.", enumLogType.Information)
             ' Any nonzero StatusCode is only logged at level 3 and the method returns normally.
             ' Callers cannot tell a rejected import from a successful one except through the log.
             If CUInt(oOutParams("StatusCode")) = CDbl("0") Then
-                AddLine(sFile & " MOF File was imported", 1)
+                AddLine(sFile & " MOF File was imported", enumLogType.Information)
             Else
-                AddLine(sFile & " MOF file was not imported.", 3)
+                AddLine(sFile & " MOF file was not imported.", enumLogType.Error)
             End If
 
         Catch ex As Exception
             ' Read, connect and invoke failures all end here and are logged at level 3, not
             ' rethrown. The next import still runs.
-            AddLine("Error in Importing: " & sFile & ". " & ex.Message, 3)
+            AddLine("Error in Importing: " & sFile & ". " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -354,7 +354,7 @@ Partial Module ReportsModule
         ofilestream.WriteLine("")
 
         ofilestream.Close()
-        AddLine("Operating System Mof file written", 1)
+        AddLine("Operating System Mof file written", enumLogType.Information)
 
         ' Close above must run before this import for the same reason: the file is only complete
         ' on disk once the writer is flushed.

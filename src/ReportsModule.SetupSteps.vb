@@ -49,19 +49,19 @@ Partial Module ReportsModule
             ' means uploaded but not yet active, 1 means active, and any other value is an upload
             ' error, logged and shown on the label.
             If sVal = 0 Then
-                AddLine("Power BI Reports have been uploaded. Please wait 15-20 minutes for them to be active.", 1)
+                AddLine("Power BI Reports have been uploaded. Please wait 15-20 minutes for them to be active.", enumLogType.Information)
 
                 frmMain.lblBI.Text = "Power BI Reports have been uploaded. Please wait 15-20 minutes for them to be active."
             ElseIf sVal = 1 Then
-                AddLine("Power BI Reports have been uploaded and are now active.", 1)
+                AddLine("Power BI Reports have been uploaded and are now active.", enumLogType.Information)
                 ' The label is hidden only once the reports are active.
                 frmMain.lblBI.Visible = False
             Else
-                AddLine("There were errors in the upload of the Power BI reports: " & sVal, 1)
+                AddLine("There were errors in the upload of the Power BI reports: " & sVal, enumLogType.Information)
                 frmMain.lblBI.Text = "There were errors in the upload of the Power BI reports: " & sVal
             End If
         Catch ex As Exception
-            AddLine("Error in CheckOnBIReports: " & ex.Message, 3)
+            AddLine("Error in CheckOnBIReports: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 
@@ -91,7 +91,7 @@ Partial Module ReportsModule
             ' The report name is the text after "=*"; "3=*Top Users" gives "Top Users". If "=*" is
             ' missing, IndexOf gives -1 and only the first character is dropped.
             sReport = sReport.Substring(iPos + 2)
-            AddLine("Creating: " & sReport, 1)
+            AddLine("Creating: " & sReport, enumLogType.Information)
             ' gsListofReports is read from 1 to giReportCount. There is no Exit For, so every
             ' entry with the same name is processed.
             For iCount = 1 To giReportCount
@@ -112,8 +112,8 @@ Partial Module ReportsModule
                         If gsListofReports(iCount).iLink > 0 Then
                             For iInnerCount = iCount + 1 To giReportCount
                                 If gsListofReports(iCount).iLink = gsListofReports(iInnerCount).iLink Then
-                                    AddLine("Creating: " & gsListofReports(iInnerCount).sName, 1)
-                                    AddLine("Link: " & gsListofReports(iCount).iLink.ToString & " " & gsListofReports(iInnerCount).iLink.ToString, 1)
+                                    AddLine("Creating: " & gsListofReports(iInnerCount).sName, enumLogType.Information)
+                                    AddLine("Link: " & gsListofReports(iCount).iLink.ToString & " " & gsListofReports(iInnerCount).iLink.ToString, enumLogType.Information)
 
                                     If gsListofReports(iInnerCount).sSPSQL <> "" Then
                                         CreateSProcedure(iInnerCount)
@@ -129,7 +129,7 @@ Partial Module ReportsModule
             Next
         Catch ex As Exception
             ' Any failure stops the rest of the loop and sets gbError for the caller.
-            AddLine("Error handler triggered in CreateIndividualReports: " & ex.Message, 3)
+            AddLine("Error handler triggered in CreateIndividualReports: " & ex.Message, enumLogType.Error)
             gbError = True
         End Try
     End Sub
@@ -163,7 +163,7 @@ Partial Module ReportsModule
 
         CreateFunction(sName, sParms, sSql)
 
-        AddLine("Split Function created.", 1)
+        AddLine("Split Function created.", enumLogType.Information)
     End Sub
 
     Private Sub AddCI_Baseline()
@@ -209,13 +209,13 @@ Partial Module ReportsModule
             End If
 
             If bCI Then
-                AddLine("CI and Baseline already exist", 1)
+                AddLine("CI and Baseline already exist", enumLogType.Information)
             Else
-                AddLine("CI and Baseline do not exist", 1)
+                AddLine("CI and Baseline do not exist", enumLogType.Information)
             End If
 
         Catch ex As Exception
-            AddLine("Error in CheckForCI: " & ex.Message, 3)
+            AddLine("Error in CheckForCI: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -228,7 +228,7 @@ Partial Module ReportsModule
         Dim oElement As Object
 
         Try
-            AddLine("Starting Creation", 1)
+            AddLine("Starting Creation", enumLogType.Information)
             ' Only "CM07" and "CM12" choose a file. Any other value leaves the path empty,
             ' ReadAllText throws, and nothing is created.
             Select Case gsSCCMVer
@@ -260,10 +260,10 @@ Partial Module ReportsModule
             oElement.SDMPackageXML = sXML
             oElement.Put_()
 
-            AddLine("Finished Creation", 1)
+            AddLine("Finished Creation", enumLogType.Information)
 
         Catch ex As Exception
-            AddLine("Error in CreateCI_Baseline: " & ex.Message, 3)
+            AddLine("Error in CreateCI_Baseline: " & ex.Message, enumLogType.Error)
 
         End Try
     End Sub
@@ -551,7 +551,7 @@ Partial Module ReportsModule
             sSql = "Create Function " & sName & " with ENCRYPTION as " & sCount & sBody
         End If
 
-        AddLine("Sql: " & sSql, 1)
+        AddLine("Sql: " & sSql, enumLogType.Information)
 
         ' Cleared just before the create statement and read right after it. If it is still False,
         ' the function name is queued in maReportsNeedingData and mbDataToBeCaptured is raised.
@@ -560,10 +560,10 @@ Partial Module ReportsModule
         ExecuteSQLStmt(sSql, sName)
 
         If mbCreated Then
-            AddLine("Report " & sName & " Created.", 1)
+            AddLine("Report " & sName & " Created.", enumLogType.Information)
         Else
             mbDataToBeCaptured = True
-            AddLine("Report " & sName & " needs to have data captured BEFORE this report can be created.", 1)
+            AddLine("Report " & sName & " needs to have data captured BEFORE this report can be created.", enumLogType.Information)
             maReportsNeedingData.Add(sName)
         End If
 
@@ -585,7 +585,7 @@ Partial Module ReportsModule
         Dim sSchedule As String = ""
         Dim oClass
 
-        AddLine("Starting the process of: " & sAction, 1)
+        AddLine("Starting the process of: " & sAction, enumLogType.Information)
 
         Try
             ' Only these two action names are recognised. Any other text passes an empty schedule
@@ -606,15 +606,15 @@ Partial Module ReportsModule
 
             oLocator.execMethod("SMS_Client", "TriggerSchedule", oClass)
 
-            AddLine("Completed the process of: " & sAction, 1)
+            AddLine("Completed the process of: " & sAction, enumLogType.Information)
             ' Progress advances only when the trigger call returns without an exception.
             frmMain.IncrementProgress()
 
         Catch ex As ManagementException
-            AddLine(ex.Message & " : " & ex.ErrorCode & " : " & ex.ErrorInformation.ClassPath.NamespacePath.ToString, 3)
+            AddLine(ex.Message & " : " & ex.ErrorCode & " : " & ex.ErrorInformation.ClassPath.NamespacePath.ToString, enumLogType.Error)
 
         Catch ex As Exception
-            AddLine("Error occurred in RunSCCMAction: " & ex.Message, 3)
+            AddLine("Error occurred in RunSCCMAction: " & ex.Message, enumLogType.Error)
 
         End Try
     End Sub
@@ -637,9 +637,9 @@ Partial Module ReportsModule
             ' module.
             gsDir = oKey.GetValue("File_Location")
 
-            AddLine("gsDir: " & gsDir, 1)
+            AddLine("gsDir: " & gsDir, enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error in GetDirectoryPath: " & ex.Message, 3)
+            AddLine("Error in GetDirectoryPath: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 

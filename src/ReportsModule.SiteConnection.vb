@@ -19,14 +19,14 @@ Partial Module ReportsModule
                 ExecuteSQLStmt("Select * from " & gsViewName, "Test")
                 iCount += 1
                 If mbCreated = True Then
-                    AddLine(gsViewName & " exists.", 1)
+                    AddLine(gsViewName & " exists.", enumLogType.Information)
                     mbViewExists = True
                 Else
-                    AddLine(gsViewName & " does not exist.", 1)
+                    AddLine(gsViewName & " does not exist.", enumLogType.Information)
                     ' End stops the whole process at once, so without the MOF edit option setup
                     ' never reaches the later steps.
                     If Not gbEditMOF = True Then
-                        AddLine("A MOF edit is required to create the reports/SP's. The view does not exist and the Update sms_def.mof checkbox is not checked. Exiting setup.", 2)
+                        AddLine("A MOF edit is required to create the reports/SP's. The view does not exist and the Update sms_def.mof checkbox is not checked. Exiting setup.", enumLogType.Warning)
                         MsgBox("A MOF edit is required to create the reports/SP's. The view does not exist and the Update sms_def.mof checkbox is not checked. Please re-run setup and Update sms_def.mof")
                         End
                     Else
@@ -42,7 +42,7 @@ Partial Module ReportsModule
             End While
             frmMain.IncrementProgress()
         Catch ex As Exception
-            AddLine("Error occurred in CheckForSQLView: " & ex.Message, 3)
+            AddLine("Error occurred in CheckForSQLView: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub CheckForFNExistance(ByVal sSPName As String)
@@ -72,9 +72,9 @@ Partial Module ReportsModule
                     ' The first missing procedure ends the process, so the success line is logged
                     ' once for each procedure found before that.
                     If ExecuteReader("SELECT name FROM sysobjects WHERE type = 'P' and (name = '" & Replace(goSQL(i).sName, "'", "''") & "')") Then
-                        AddLine("SP's exist.", 1)
+                        AddLine("SP's exist.", enumLogType.Information)
                     Else
-                        AddLine("Before the reports are created, you must install the SQL Stored Procedures. Please re-run setup.", 2)
+                        AddLine("Before the reports are created, you must install the SQL Stored Procedures. Please re-run setup.", enumLogType.Warning)
                         MsgBox("Before the reports are created, you must install the SQL Stored Procedures. Please re-run the setup.")
                         End
                     End If
@@ -105,7 +105,7 @@ Partial Module ReportsModule
                     strVersion = obj1.version
                 Next
             End If
-            AddLine("Version of CM: " & strVersion, 1)
+            AddLine("Version of CM: " & strVersion, enumLogType.Information)
             Obj = Nothing
             ' An empty version makes Substring throw; the catch below logs it and gsSCCMVer keeps
             ' its earlier value.
@@ -161,10 +161,10 @@ Partial Module ReportsModule
                     End If
                     Obj = Nothing
             End Select
-            AddLine("This is:" & gsSCCMVer, 1)
+            AddLine("This is:" & gsSCCMVer, enumLogType.Information)
 
         Catch ex As Exception
-            AddLine("Error in DetermineSCCMVersion: " & ex.Message, 3)
+            AddLine("Error in DetermineSCCMVersion: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Function WMIClassExists(ByVal sName As String) As Boolean
@@ -203,13 +203,13 @@ Partial Module ReportsModule
             End If
             oScope = theLocator.ConnectServer(server, "root\sms", userName, userPassword)
             If Err.Number <> Nothing Then
-                AddLine("Couldn't connect: " & Err.Description, 1)
+                AddLine("Couldn't connect: " & Err.Description, enumLogType.Information)
                 Return ""
             End If
             'if provider on local machine, connect to it.
         Catch e As Exception
             If Err.Number <> Nothing Then
-                AddLine("Couldn't connect: " & Err.Description, 1)
+                AddLine("Couldn't connect: " & Err.Description, enumLogType.Information)
                 Return ""
             End If
         End Try
@@ -224,10 +224,10 @@ Partial Module ReportsModule
                     msSiteCode = location.sitecode
                     msWMIScope = "\\" + location.Machine + "\root\sms\site_" + location.SiteCode '     "\\smsserver\root\sms\site_s01"
                     msWMIMachine = location.Machine
-                    AddLine("Site Code: " & msSiteCode, 1)
-                    AddLine("Provider name: " + location.Machine, 1)
+                    AddLine("Site Code: " & msSiteCode, enumLogType.Information)
+                    AddLine("Provider name: " + location.Machine, enumLogType.Information)
                     If Err.Number <> Nothing Then
-                        AddLine("Couldn't connect:" & Err.Description, 1)
+                        AddLine("Couldn't connect:" & Err.Description, enumLogType.Information)
                         Return ""
                     End If
                     ' On success this is the site-namespace connection; every failure path returns
@@ -237,7 +237,7 @@ Partial Module ReportsModule
             Next
             Return ""
         Catch ex As Exception
-            AddLine("Error in getting the Site code in ConnectToWMI: " & ex.Message, 3)
+            AddLine("Error in getting the Site code in ConnectToWMI: " & ex.Message, enumLogType.Error)
         End Try
         Return ""
     End Function
@@ -256,9 +256,9 @@ Partial Module ReportsModule
             new_program.ProgramFlags = newprgramflags '0x80088300
             new_program.Description = "Ralrato Tools"
             new_program.Put_()
-            AddLine("Created Program " + newProgramName, 1)
+            AddLine("Created Program " + newProgramName, enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in CreateProgram.", 3)
+            AddLine("Error handler triggered in CreateProgram.", enumLogType.Error)
         End Try
     End Sub
 

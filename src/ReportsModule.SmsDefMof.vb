@@ -18,7 +18,7 @@ Partial Module ReportsModule
         ' and this block lands at the end.
         Dim sw As New StreamWriter(msPathToEdit, True)
         Try
-            AddLine("Starting Volume MOF Edit", 1)
+            AddLine("Starting Volume MOF Edit", enumLogType.Information)
             'Start edit
             sw.WriteLine("")
             sw.WriteLine("// Ralrato - Start Ralrato Volume ")
@@ -47,9 +47,9 @@ Partial Module ReportsModule
             'End edit
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
-            AddLine("Finished Volume Edit", 1)
+            AddLine("Finished Volume Edit", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in Volume.", 3)
+            AddLine("Error handler triggered in Volume.", enumLogType.Error)
         End Try
     End Sub
     ''' <summary>
@@ -80,11 +80,11 @@ Partial Module ReportsModule
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
         Catch ex As Exception
-            AddLine("Error handler triggered in ServMOFEdit.", 3)
+            AddLine("Error handler triggered in ServMOFEdit.", enumLogType.Error)
         End Try
         ' This sits after the Try, so it is logged after a caught error too. It is not logged when
         ' the marker check returns early.
-        AddLine("End Serv MOF edit.", 1)
+        AddLine("End Serv MOF edit.", enumLogType.Information)
     End Sub
     Private Sub EditOSDefMOF()
         Try
@@ -109,11 +109,11 @@ Partial Module ReportsModule
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
         Catch ex As Exception
-            AddLine("Error in EditOSDefMOF: " & ex.Message, 3)
+            AddLine("Error in EditOSDefMOF: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
     Private Sub PrinterMOFEdit()
-        AddLine("Start Printer MOF edit.", 1)
+        AddLine("Start Printer MOF edit.", enumLogType.Information)
         ' The start line is logged before the check, so it appears even when nothing is appended.
         If CheckMOFforEdit("Class ES_Printers") = True Then Exit Sub ' Mof already edited
         Dim sw As New StreamWriter(msPathToEdit, True)
@@ -137,7 +137,7 @@ Partial Module ReportsModule
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
         Catch ex As Exception
-            AddLine("Error handler triggered in PrinterMOFEdit.", 3)
+            AddLine("Error handler triggered in PrinterMOFEdit.", enumLogType.Error)
         End Try
     End Sub
     Private Sub EditMOFBaseline()
@@ -161,9 +161,9 @@ Partial Module ReportsModule
             sw.WriteLine("// Ralrato - End Local Group Members")
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
-            AddLine("Baseline Edit complete.", 1)
+            AddLine("Baseline Edit complete.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in EditMOFBaseline.", 3)
+            AddLine("Error handler triggered in EditMOFBaseline.", enumLogType.Error)
         End Try
     End Sub
     Private Sub SQL2005Edit()
@@ -197,7 +197,7 @@ Partial Module ReportsModule
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
         Catch ex As Exception
-            AddLine("Error handler triggered in SQL2005Edit.", 3)
+            AddLine("Error handler triggered in SQL2005Edit.", enumLogType.Error)
         End Try
     End Sub
     ''' <summary>
@@ -306,9 +306,9 @@ Partial Module ReportsModule
 
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
-            AddLine("SQL Edit complete.", 1)
+            AddLine("SQL Edit complete.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in SQL Edit.", 3)
+            AddLine("Error handler triggered in SQL Edit.", enumLogType.Error)
         End Try
     End Sub
     ''' <summary>
@@ -318,7 +318,7 @@ Partial Module ReportsModule
     ''' file is not rewritten.
     ''' </summary>
     Private Sub MOFServicesEdit()
-        AddLine("Start Services MOF edit.", 1)
+        AddLine("Start Services MOF edit.", enumLogType.Information)
         Dim strFull As String = My.Computer.FileSystem.ReadAllText(msPathToEdit) 'Reads the file into a String
         ' InStr is 1-based while Substring is 0-based. If the match starts at offset 10, InStr
         ' returns 11, strStart keeps offsets 0 to 10 (including the leading S), and strEnd starts
@@ -341,12 +341,12 @@ Partial Module ReportsModule
             If (FindAfter - FindPrev) = 6 Then
                 BeforeGenSize = BeforeGenSize.Substring(0, FindPrev) & "(TRUE" & BeforeGenSize.Substring(FindAfter)
                 strFull = strStart & BeforeGenSize & AfterGenSize
-                AddLine("Services MOF edit Complete", 1)
+                AddLine("Services MOF edit Complete", enumLogType.Information)
             End If
             ' Runs whenever the group was found, whether or not the replacement happened.
             RecreateMOFFile(strFull) 'save contents of strFull to a new file
         End If
-        AddLine("End Services MOF edit.", 1)
+        AddLine("End Services MOF edit.", enumLogType.Information)
     End Sub
     Private Sub AddProxyMOFEdit()
         If CheckMOFforEdit("Ralrato - Proxy") = True Then Exit Sub ' Mof already edited
@@ -370,9 +370,9 @@ Partial Module ReportsModule
             sw.WriteLine("// Ralrato - End Proxy")
             sw.Flush() 'Clear sw buffer
             sw.Close() 'close StreamWriter to file
-            AddLine("Proxy Edit complete.", 1)
+            AddLine("Proxy Edit complete.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error handler triggered in Proxy Edit.", 3)
+            AddLine("Error handler triggered in Proxy Edit.", enumLogType.Error)
         End Try
     End Sub
     ''' <summary>
@@ -381,7 +381,7 @@ Partial Module ReportsModule
     ''' after its anchor throws to the caller and the file is not rewritten.
     ''' </summary>
     Private Sub EditShare()
-        AddLine("Start Share MOF edit.", 1)
+        AddLine("Start Share MOF edit.", enumLogType.Information)
         Dim strFull As String = My.Computer.FileSystem.ReadAllText(msPathToEdit) 'Reads the file into a String
         ' As in MOFServicesEdit, index is 1-based. Here the tail is cut at index - 1, so it starts
         ' at the S, and that character is in both parts.
@@ -402,7 +402,7 @@ Partial Module ReportsModule
                 FindAfter.TrimStart()
             End If
             strFull = BeforeStrTwo & FindAfter & AfterStr
-            AddLine("Header MOF edit of Share group Complete", 1)
+            AddLine("Header MOF edit of Share group Complete", enumLogType.Information)
 
             BeforeStr = strFull.Substring(0, index)
             AfterStr = strFull.Substring(index)
@@ -421,7 +421,7 @@ Partial Module ReportsModule
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
 
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of AccessMask Complete", 1)
+                AddLine("Share MOF edit of AccessMask Complete", enumLogType.Information)
             End If
 
             ' Each TRUE replacement makes the text one character shorter, so the group is looked
@@ -439,7 +439,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of AllowMaximum Complete", 1)
+                AddLine("Share MOF edit of AllowMaximum Complete", enumLogType.Information)
             End If
 
 
@@ -454,7 +454,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Caption Complete", 1)
+                AddLine("Share MOF edit of Caption Complete", enumLogType.Information)
             End If
 
 
@@ -469,7 +469,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Description Complete", 1)
+                AddLine("Share MOF edit of Description Complete", enumLogType.Information)
             End If
 
             index = InStr(strFull, "SMS_Group_Name (""Shares""),")
@@ -483,7 +483,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of InstallDate Complete", 1)
+                AddLine("Share MOF edit of InstallDate Complete", enumLogType.Information)
             End If
 
             index = InStr(strFull, "SMS_Group_Name (""Shares""),")
@@ -497,7 +497,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of MaximumAllowed Complete", 1)
+                AddLine("Share MOF edit of MaximumAllowed Complete", enumLogType.Information)
             End If
 
             ' This edit is anchored on the class line rather than the group name. The text after
@@ -514,7 +514,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Name Complete", 1)
+                AddLine("Share MOF edit of Name Complete", enumLogType.Information)
             End If
 
 
@@ -529,7 +529,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Path Complete", 1)
+                AddLine("Share MOF edit of Path Complete", enumLogType.Information)
             End If
 
 
@@ -544,7 +544,7 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Status Complete", 1)
+                AddLine("Share MOF edit of Status Complete", enumLogType.Information)
             End If
 
 
@@ -562,14 +562,14 @@ Partial Module ReportsModule
             If (FindAfterTwo - FindPrevTwo) = 6 Then
                 BeforeStrTwo = BeforeStrTwo.Substring(0, FindPrevTwo) & "(TRUE" & BeforeStrTwo.Substring(FindAfterTwo)
                 strFull = BeforeStr & BeforeStrTwo & FindAfter
-                AddLine("Share MOF edit of Type Complete", 1)
+                AddLine("Share MOF edit of Type Complete", enumLogType.Information)
 
             End If
 
             ' Runs whenever the group was found, whether or not any property edit happened.
             RecreateMOFFile(strFull) 'save contents of strFull to a new file
         End If
-        AddLine("End Share MOF edit.", 1)
+        AddLine("End Share MOF edit.", enumLogType.Information)
     End Sub
 #End Region
 

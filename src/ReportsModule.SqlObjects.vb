@@ -34,7 +34,7 @@ Partial Module ReportsModule
 
         Catch ex As Exception
 
-            AddLine("Error handler triggered in RecreateMOFFile", 3)
+            AddLine("Error handler triggered in RecreateMOFFile", enumLogType.Error)
 
         End Try
 
@@ -61,7 +61,7 @@ Partial Module ReportsModule
 
             If iCheck <> 0 Then
                 CheckMOFforEdit = True
-                AddLine("MOF edit exists for: " & sstring, 1)
+                AddLine("MOF edit exists for: " & sstring, enumLogType.Information)
 
             Else
                 CheckMOFforEdit = False
@@ -71,7 +71,7 @@ Partial Module ReportsModule
 
         Catch ex As Exception
 
-            AddLine("Error handler triggered in CheckMOFforEdit: " & ex.Message, 3)
+            AddLine("Error handler triggered in CheckMOFforEdit: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -125,7 +125,7 @@ Partial Module ReportsModule
             My.Computer.FileSystem.RenameFile(msPathEdited, sType & ".mof")
 
         Catch ex As Exception
-            AddLine("Error in RenameMOF: " & ex.Message, 3)
+            AddLine("Error in RenameMOF: " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -163,10 +163,10 @@ Partial Module ReportsModule
 
             My.Computer.FileSystem.CopyFile(msPath, msPathToEdit)
 
-            AddLine("Backup Complete", 1)
+            AddLine("Backup Complete", enumLogType.Information)
 
         Catch ex As Exception
-            AddLine("Error handler triggered in BackupMOF: " & ex.Message, 3)
+            AddLine("Error handler triggered in BackupMOF: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -182,12 +182,12 @@ Partial Module ReportsModule
             ' Takes the report name after the "=*" marker, for example "abc=*Name" gives "Name".
             pos = sReport.IndexOf("=*")
             sReport = sReport.Substring(pos + 2)
-            AddLine("Report Count: " & giReportCount.ToString, 1)
+            AddLine("Report Count: " & giReportCount.ToString, enumLogType.Information)
 
             For i = 1 To giReportCount
 
                 If sReport = gsListOfReports(i).sName Then
-                    AddLine("Creating SP's for: " & sReport, 1)
+                    AddLine("Creating SP's for: " & sReport, enumLogType.Information)
                     With gsListOfReports(i)
                         ' A report's SQL objects sit in goSQL from iSQLEntryPoint for iNumSQL
                         ' entries. A count of zero creates none.
@@ -198,7 +198,7 @@ Partial Module ReportsModule
                         Next
                     End With
                     If gbCreateReports Then
-                        AddLine("Creating Report: " & sReport, 1)
+                        AddLine("Creating Report: " & sReport, enumLogType.Information)
                         gsParentFolder = gsListOfReports(i).sCategory
                         CreateSRSReport(gsListOfReports(i).sRDL, gsListOfReports(i).sName)
                     End If
@@ -207,7 +207,7 @@ Partial Module ReportsModule
                     ' into the primary report's gsParentFolder and then hidden. Only entries after
                     ' i are searched.
                     If gsListOfReports(i).iLink > 0 Then
-                        AddLine("Creating Linked Report", 1)
+                        AddLine("Creating Linked Report", enumLogType.Information)
                         For j = (i + 1) To giReportCount
                             If gsListOfReports(i).iLink = gsListOfReports(j).iLink Then
                                 With gsListOfReports(j)
@@ -215,13 +215,13 @@ Partial Module ReportsModule
                                     For h = .iSQLEntryPoint To .iSQLEntryPoint + .iNumSQL - 1
                                         Dim sType As String
                                         sType = goSQL(h).sType
-                                        AddLine("Creating SP's for: " & gsListOfReports(j).sName, 1)
+                                        AddLine("Creating SP's for: " & gsListOfReports(j).sName, enumLogType.Information)
                                         CreateSQL(h, sType)
                                     Next
                                 End With
                                 If gbCreateReports Then
-                                    AddLine("Creating: " & gsListOfReports(j).sName, 1)
-                                    AddLine("Link: " & gsListOfReports(i).iLink.ToString + " " + gsListOfReports(j).iLink.ToString, 1)
+                                    AddLine("Creating: " & gsListOfReports(j).sName, enumLogType.Information)
+                                    AddLine("Link: " & gsListOfReports(i).iLink.ToString + " " + gsListOfReports(j).iLink.ToString, enumLogType.Information)
                                     CreateSRSReport(gsListOfReports(j).sRDL, gsListOfReports(j).sName)
                                     HideReport("/" & gsSRSFolder & "/" & gsParentFolder & "/" & gsListOfReports(j).sName)
                                 End If
@@ -232,7 +232,7 @@ Partial Module ReportsModule
             Next
 
         Catch ex As Exception
-            AddLine("Error handler triggered in CreateIndividualReports2: " & ex.Message, 3)
+            AddLine("Error handler triggered in CreateIndividualReports2: " & ex.Message, enumLogType.Error)
             gbError = True
         End Try
 
@@ -245,7 +245,7 @@ Partial Module ReportsModule
 
         Try
 
-            AddLine("Starting to create sql: " & goSQL(iPos).sName, 1)
+            AddLine("Starting to create sql: " & goSQL(iPos).sName, enumLogType.Information)
             ' A Date left at its default means no expiry. Otherwise the body is prefixed so that
             ' after gsExpiryDate the object returns the expiry message, and the Else covers the
             ' Begin...End block built below. gsExpiryDate is embedded as a SQL string literal, so
@@ -293,10 +293,10 @@ Partial Module ReportsModule
             ' A failed create is treated as the objects it reads not being there yet, so the name
             ' is queued for the data-capture message rather than raised as an error.
             If mbCreated Then
-                AddLine("SQL for: " & sName & " Created.", 1)
+                AddLine("SQL for: " & sName & " Created.", enumLogType.Information)
             Else
                 mbDataToBeCaptured = True
-                AddLine("SQL For: " & sName & " needs to have data captured BEFORE this report can be created.", 1)
+                AddLine("SQL For: " & sName & " needs to have data captured BEFORE this report can be created.", enumLogType.Information)
                 maReportsNeedingData.Add(sName)
             End If
 
@@ -305,7 +305,7 @@ Partial Module ReportsModule
             GrantExecute2(sName, sType)
 
         Catch ex As Exception
-            AddLine("Error in CreateSQL: " & ex.Message, 3)
+            AddLine("Error in CreateSQL: " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -340,14 +340,14 @@ Partial Module ReportsModule
 
             ExecuteSQLStmt(sSql, sName)
             If mbCreated Then
-                AddLine("SQL for: " & sName & " granted permission.", 1)
+                AddLine("SQL for: " & sName & " granted permission.", enumLogType.Information)
 
             Else
-                AddLine("SQL for: " & sName & " NOT granted permission.", 1)
+                AddLine("SQL for: " & sName & " NOT granted permission.", enumLogType.Information)
             End If
 
         Catch ex As Exception
-            AddLine("Error in GrantExecute2: " & ex.Message, 3)
+            AddLine("Error in GrantExecute2: " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -355,7 +355,7 @@ Partial Module ReportsModule
     Private Sub SetSecurityonSynonyms()
         Dim sSql As String
 
-        AddLine("Setting Security on synonyms", 1)
+        AddLine("Setting Security on synonyms", enumLogType.Information)
 
         If gsSCCMVer = "CM07" Then
             sSql = "exec sp_MSforeachTable @command1='grant select on ? to [webreport_approle],[smsschm_users]'"
@@ -420,7 +420,7 @@ Partial Module ReportsModule
                                     iLength = iLength + 1
                                 Next I2
                                 gsServer = server.Substring(iLength)
-                                AddLine("Report Server: " & gsServer, 1)
+                                AddLine("Report Server: " & gsServer, enumLogType.Information)
                                 ' Leaves only the character scan. With several matching site
                                 ' systems, the last one processed sets msDB and gsServer. If no
                                 ' "]" is found, gsServer keeps its earlier value.
@@ -432,7 +432,7 @@ Partial Module ReportsModule
                     End Select
                 ElseIf sState = "DB" Then
                     msDB = server
-                    AddLine("Report DB: " & msDB, 1)
+                    AddLine("Report DB: " & msDB, enumLogType.Information)
                     server = ""
                     sState = "Middle"
                 End If
@@ -446,7 +446,7 @@ Partial Module ReportsModule
 
             For Each oItem In oItems
                 gsPort = oItem.configuration
-                AddLine("Port: " & gsPort, 1)
+                AddLine("Port: " & gsPort, enumLogType.Information)
             Next
 
         End If
@@ -499,10 +499,10 @@ Partial Module ReportsModule
                         ExecuteSQLStmt(sSql, gsPromptText)
 
                         If mbCreated Then
-                            AddLine("Stored Procedure: " & gsPromptText & " Created.", 1)
+                            AddLine("Stored Procedure: " & gsPromptText & " Created.", enumLogType.Information)
                         Else
                             mbDataToBeCaptured = True
-                            AddLine("Stored Procedure: " & gsPromptText & " needs to have data captured BEFORE this report can be created.", 1)
+                            AddLine("Stored Procedure: " & gsPromptText & " needs to have data captured BEFORE this report can be created.", enumLogType.Information)
 
                             ' The report name is queued here, not the procedure name.
                             maReportsNeedingData.Add(.sName)
@@ -525,10 +525,10 @@ Partial Module ReportsModule
                 ExecuteSQLStmt(sSql, .sSP)
 
                 If mbCreated Then
-                    AddLine("Stored Procedure: " & .sSP & " Created.", 1)
+                    AddLine("Stored Procedure: " & .sSP & " Created.", enumLogType.Information)
                 Else
                     mbDataToBeCaptured = True
-                    AddLine("Stored Procedure: " & .sSP & " needs to have data captured BEFORE this report can be created.", 1)
+                    AddLine("Stored Procedure: " & .sSP & " needs to have data captured BEFORE this report can be created.", enumLogType.Information)
                     maReportsNeedingData.Add(.sName)
                 End If
 
@@ -537,10 +537,10 @@ Partial Module ReportsModule
             End With
         Catch ex As SqlException
 
-            AddLine("Sql ERROR: " & ex.ToString, 3)
+            AddLine("Sql ERROR: " & ex.ToString, enumLogType.Error)
 
         Catch ex As Exception
-            AddLine("Error in CreateSProcedure: " & ex.Message, 3)
+            AddLine("Error in CreateSProcedure: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -559,10 +559,10 @@ Partial Module ReportsModule
                 End If
                 ExecuteSQLStmt(sSql, .sSP)
                 If mbCreated Then
-                    AddLine("Stored Procedure: " & .sSP & " granted permission.", 1)
+                    AddLine("Stored Procedure: " & .sSP & " granted permission.", enumLogType.Information)
 
                 Else
-                    AddLine("Stored Procedure: " & .sSP & " NOT granted permission.", 1)
+                    AddLine("Stored Procedure: " & .sSP & " NOT granted permission.", enumLogType.Information)
                 End If
                 Exit Sub
             End If
@@ -575,10 +575,10 @@ Partial Module ReportsModule
             End If
             ExecuteSQLStmt(sSql, gsPromptText)
             If mbCreated Then
-                AddLine("Stored Procedure: " & gsPromptText & " granted permission.", 1)
+                AddLine("Stored Procedure: " & gsPromptText & " granted permission.", enumLogType.Information)
 
             Else
-                AddLine("Stored Procedure: " & gsPromptText & " NOT granted permission.", 1)
+                AddLine("Stored Procedure: " & gsPromptText & " NOT granted permission.", enumLogType.Information)
             End If
         End With
     End Sub
@@ -600,7 +600,7 @@ Partial Module ReportsModule
         Try
             mcmd.ExecuteNonQuery()
         Catch ex As SqlException
-            AddLine(ex.Message.ToString & sName, 3)
+            AddLine(ex.Message.ToString & sName, enumLogType.Error)
             mbCreated = False
         End Try
 
@@ -634,7 +634,7 @@ Partial Module ReportsModule
             ExecuteReader = bDataFound
 
         Catch ex As Exception
-            AddLine("Error in ExecuteReader: " & ex.Message, 3)
+            AddLine("Error in ExecuteReader: " & ex.Message, enumLogType.Error)
             ExecuteReader = bDataFound
         End Try
 
@@ -663,7 +663,7 @@ Partial Module ReportsModule
 
         Try
 
-            AddLine("Starting GetSQLVersion", 1)
+            AddLine("Starting GetSQLVersion", enumLogType.Information)
             mConn = New SqlConnection(msgoConnectionString)
             sSql = "Select @@Version"
             If mConn.State = ConnectionState.Open Then
@@ -679,14 +679,14 @@ Partial Module ReportsModule
             ' With several rows the last one is kept. On failure gsSQLVer keeps its previous
             ' value.
             While dr.Read()
-                AddLine("SQL Version: " & dr.Item(0).ToString, 1)
+                AddLine("SQL Version: " & dr.Item(0).ToString, enumLogType.Information)
                 gsSQLVer = dr.Item(0).ToString
             End While
             dr.Close()
             mConn.Close()
 
         Catch ex As Exception
-            AddLine("Error in GetSQLVersion: " & ex.Message, 3)
+            AddLine("Error in GetSQLVersion: " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -720,10 +720,10 @@ Partial Module ReportsModule
 
         If mbCreated Then
 
-            AddLine("Report " & sReportName & " Created.", 1)
+            AddLine("Report " & sReportName & " Created.", enumLogType.Information)
         Else
             mbDataToBeCaptured = True
-            AddLine("Report " & sReportName & " needs to have data captured BEFORE this report can be created.", 1)
+            AddLine("Report " & sReportName & " needs to have data captured BEFORE this report can be created.", enumLogType.Information)
 
             maReportsNeedingData.Add(sReportName)
         End If

@@ -35,7 +35,7 @@ Partial Module ReportsModule
                         ' harmless.
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_Proxy0] TO [smsschm_users]", "Security on Proxy Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_Proxy0] TO [smsschm_users]", "Security on Proxy Synonym")
-                        AddLine("Security set on Proxy", 1)
+                        AddLine("Security set on Proxy", enumLogType.Information)
                     End If
 
 
@@ -44,7 +44,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
-                        AddLine("Security set on SQL 05", 1)
+                        AddLine("Security set on SQL 05", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_SQL080"
@@ -52,7 +52,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
-                        AddLine("Security set on SQL 08", 1)
+                        AddLine("Security set on SQL 08", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_SQL_20120"
@@ -60,7 +60,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
-                        AddLine("Security set on SQL 12", 1)
+                        AddLine("Security set on SQL 12", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_LocalAdmins0"
@@ -68,7 +68,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_LocalAdmins0] TO [smsschm_users]", "Security on Local Admin Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_LocalAdmins0] TO [smsschm_users]", "Security on Local Admin Synonym")
-                        AddLine("Security set on Local Admin", 1)
+                        AddLine("Security set on Local Admin", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_SharePerms0"
@@ -76,7 +76,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SharePerms0] TO [smsschm_users]", "Security on SharePerms Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SharePerms0] TO [smsschm_users]", "Security on SharePerms Synonym")
-                        AddLine("Security set on SharePerms", 1)
+                        AddLine("Security set on SharePerms", enumLogType.Information)
                     End If
 
 
@@ -85,7 +85,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_IIS_70] TO [smsschm_users]", "Security on IIS_70 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_IIS_70] TO [smsschm_users]", "Security on IIS_70 Synonym")
-                        AddLine("Security set on IIS_70", 1)
+                        AddLine("Security set on IIS_70", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_IIS_60"
@@ -93,7 +93,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_IIS_60] TO [smsschm_users]", "Security on IIS_60 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_IIS_60] TO [smsschm_users]", "Security on IIS_60 Synonym")
-                        AddLine("Security set on IIS_60", 1)
+                        AddLine("Security set on IIS_60", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_Database0"
@@ -101,7 +101,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Database0] TO [smsschm_users]", "Security on ES_Database Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Database0] TO [smsschm_users]", "Security on ES_Database Synonym")
-                        AddLine("Security set on ES_Database", 1)
+                        AddLine("Security set on ES_Database", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_SQL2K0"
@@ -109,7 +109,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL2K0] TO [smsschm_users]", "Security on ES_SQL2K Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL2K0] TO [smsschm_users]", "Security on ES_SQL2K Synonym")
-                        AddLine("Security set on ES_SQL2K", 1)
+                        AddLine("Security set on ES_SQL2K", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_Shares0"
@@ -117,7 +117,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Shares0] TO [smsschm_users]", "Security on ES_Shares Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Shares0] TO [smsschm_users]", "Security on ES_Shares Synonym")
-                        AddLine("Security set on ES_Shares", 1)
+                        AddLine("Security set on ES_Shares", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_MicrosoftBDDInfo"
@@ -125,7 +125,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_MicrosoftBDDINFO] TO [smsschm_users]", "Security on Microsoft_BDDINFO Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_MicrosoftBDDINFO] TO [smsschm_users]", "Security on Microsoft_BDDINFO Synonym")
-                        AddLine("Security set on Microsoft_BDDINFO0", 1)
+                        AddLine("Security set on Microsoft_BDDINFO0", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_PackageInv0"
@@ -133,7 +133,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_PackageInv0] TO [smsschm_users]", "Security on PackageInv Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_PackageInv0] TO [smsschm_users]", "Security on PackageInv Synonym")
-                        AddLine("Security set on PackageInv", 1)
+                        AddLine("Security set on PackageInv", enumLogType.Information)
                     End If
 
 
@@ -142,21 +142,21 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_PackageInv640] TO [smsschm_users]", "Security on PackageInv64 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_PackageInv640] TO [smsschm_users]", "Security on PackageInv64 Synonym")
-                        AddLine("Security set on PackageInv64", 1)
+                        AddLine("Security set on PackageInv64", enumLogType.Information)
                     End If
 
                     ' These two grants are not preceded by CheckForSQLView.
                     ExecuteSQLStmt("GRANT SELECT ON [dbo].[vSMS_UpdatesAssignment] TO [smsschm_users]", "Security on vSMS_UpdatesAssignment view")
-                    AddLine("Security set on vSMS_UpdatesAssignment", 1)
+                    AddLine("Security set on vSMS_UpdatesAssignment", enumLogType.Information)
                     ExecuteSQLStmt("GRANT SELECT ON [dbo].[CI_AssignmentTargetedCIs] TO [smsschm_users]", "Security on CI_AssignmentTargetedCIs Table")
-                    AddLine("Security set on CI_AssignmentTargetedCIs", 1)
+                    AddLine("Security set on CI_AssignmentTargetedCIs", enumLogType.Information)
                 Case "Services"
                     gsViewName = "v_GS_Ralrato_ES_Services0"
                     CheckForSQLView()
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Services0] TO [smsschm_users]", "Security on Services Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Services0] TO [smsschm_users]", "Security on Services Synonym")
-                        AddLine("Security set on Services", 1)
+                        AddLine("Security set on Services", enumLogType.Information)
                     End If
 
                 ' "SQL" covers the 2005, 2008, 2012 and 2014 components together. The
@@ -167,7 +167,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
-                        AddLine("Security set on SQL 05", 1)
+                        AddLine("Security set on SQL 05", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_ES_SQL080"
@@ -175,7 +175,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
-                        AddLine("Security set on SQL 08", 1)
+                        AddLine("Security set on SQL 08", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_SQL_20120"
@@ -183,7 +183,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
-                        AddLine("Security set on SQL 12", 1)
+                        AddLine("Security set on SQL 12", enumLogType.Information)
                     End If
 
                     gsViewName = "v_GS_Ralrato_SQL_20140"
@@ -191,7 +191,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL_20140] TO [smsschm_users]", "Security on SQL14 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL_20140] TO [smsschm_users]", "Security on SQL14 Synonym")
-                        AddLine("Security set on SQL 14", 1)
+                        AddLine("Security set on SQL 14", enumLogType.Information)
                     End If
 
                 Case "SQL2005"
@@ -200,7 +200,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL050] TO [smsschm_users]", "Security on SQL05 Synonym")
-                        AddLine("Security set on SQL 05", 1)
+                        AddLine("Security set on SQL 05", enumLogType.Information)
                     End If
 
                 Case "SQL2008"
@@ -209,7 +209,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL080] TO [smsschm_users]", "Security on SQL08 Synonym")
-                        AddLine("Security set on SQL 08", 1)
+                        AddLine("Security set on SQL 08", enumLogType.Information)
                     End If
 
 
@@ -219,7 +219,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL_20120] TO [smsschm_users]", "Security on SQL12 Synonym")
-                        AddLine("Security set on SQL 12", 1)
+                        AddLine("Security set on SQL 12", enumLogType.Information)
                     End If
 
 
@@ -229,7 +229,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_LocalGroupMemebers0] TO [smsschm_users]", "Security on Local Group Members Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_LocalGroupMemebers0] TO [smsschm_users]", "Security on Local Group Members Synonym")
-                        AddLine("Security set on Local Group Members", 1)
+                        AddLine("Security set on Local Group Members", enumLogType.Information)
 
                     End If
 
@@ -240,7 +240,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_LocalAdmins0] TO [smsschm_users]", "Security on Local Admin Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_LocalAdmins0] TO [smsschm_users]", "Security on Local Admin Synonym")
-                        AddLine("Security set on Local Admin", 1)
+                        AddLine("Security set on Local Admin", enumLogType.Information)
                     End If
 
 
@@ -250,7 +250,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SharePerms0] TO [smsschm_users]", "Security on SharePerms Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SharePerms0] TO [smsschm_users]", "Security on SharePerms Synonym")
-                        AddLine("Security set on SharePerms", 1)
+                        AddLine("Security set on SharePerms", enumLogType.Information)
                     End If
 
 
@@ -260,7 +260,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_IIS_70] TO [smsschm_users]", "Security on IIS_70 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_IIS_70] TO [smsschm_users]", "Security on IIS_70 Synonym")
-                        AddLine("Security set on IIS_70", 1)
+                        AddLine("Security set on IIS_70", enumLogType.Information)
                     End If
 
                 Case "IIS6"
@@ -269,7 +269,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_IIS_60] TO [smsschm_users]", "Security on IIS_60 Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_IIS_60] TO [smsschm_users]", "Security on IIS_60 Synonym")
-                        AddLine("Security set on IIS_60", 1)
+                        AddLine("Security set on IIS_60", enumLogType.Information)
                     End If
 
 
@@ -279,7 +279,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQLdbs0] TO [smsschm_users]", "Security on ES_SQLdbs Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQLdbs0] TO [smsschm_users]", "Security on ES_SQLdbs Synonym")
-                        AddLine("Security set on ES_SQLdbs", 1)
+                        AddLine("Security set on ES_SQLdbs", enumLogType.Information)
                     End If
 
                 Case "SQL2K"
@@ -288,7 +288,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_SQL2K0] TO [smsschm_users]", "Security on ES_SQL2K Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_SQL2K0] TO [smsschm_users]", "Security on ES_SQL2K Synonym")
-                        AddLine("Security set on ES_SQL2K", 1)
+                        AddLine("Security set on ES_SQL2K", enumLogType.Information)
                     End If
 
 
@@ -298,7 +298,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Shares0] TO [smsschm_users]", "Security on ES_Shares Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Shares0] TO [smsschm_users]", "Security on ES_Shares Synonym")
-                        AddLine("Security set on ES_Shares", 1)
+                        AddLine("Security set on ES_Shares", enumLogType.Information)
                     End If
 
 
@@ -329,7 +329,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Computer_System0] TO [smsschm_users]", "Security on Computer System Synonym")
-                        AddLine("Security set on Computer System", 1)
+                        AddLine("Security set on Computer System", enumLogType.Information)
                     End If
                 Case "WEI"
                     gsViewName = "v_GS_ES_Windows_Experience0"
@@ -337,7 +337,7 @@ Partial Module ReportsModule
                     If mbViewExists = True Then
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_GS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
                         ExecuteSQLStmt("GRANT SELECT ON [dbo].[v_HS_ES_Windows_Experience0] TO [smsschm_users]", "Security on Computer System Synonym")
-                        AddLine("Security set on WEI", 1)
+                        AddLine("Security set on WEI", enumLogType.Information)
                     End If
 
             End Select
@@ -346,7 +346,7 @@ Partial Module ReportsModule
 
 
         Catch ex As Exception
-            AddLine("Error in SetSynonymPermissions: " & ex.Message, 3)
+            AddLine("Error in SetSynonymPermissions: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -387,12 +387,12 @@ Partial Module ReportsModule
 
             ' Closing flushes the buffer and releases the file before the upload reads it.
             objOWriter.Close()
-            AddLine("Shares Mof file written", 1)
+            AddLine("Shares Mof file written", enumLogType.Information)
 
             UploadMOFFile(MOFFile)
 
         Catch ex As Exception
-            AddLine("Error in WriteShareMOFEdit: " & ex.Message, 3)
+            AddLine("Error in WriteShareMOFEdit: " & ex.Message, enumLogType.Error)
 
         End Try
 
@@ -432,7 +432,7 @@ Partial Module ReportsModule
 
         ' The file is closed before the upload so its content is complete on disk.
         objOWriter.Close()
-        AddLine("Proxy Mof file written", 1)
+        AddLine("Proxy Mof file written", enumLogType.Information)
 
         UploadMOFFile(gsDir & "\proxy.mof")
 
@@ -465,7 +465,7 @@ Partial Module ReportsModule
         objOWriter.WriteLine("")
 
         objOWriter.Close()
-        AddLine("Local Admins Mof file written", 1)
+        AddLine("Local Admins Mof file written", enumLogType.Information)
 
         UploadMOFFile(gsDir & "\LocalAdmins.mof")
 
@@ -503,7 +503,7 @@ Partial Module ReportsModule
 
         ' The writer is closed before the upload so the file is flushed and released.
         objOWriter.Close()
-        AddLine("Share Permissons Mof file written", 1)
+        AddLine("Share Permissons Mof file written", enumLogType.Information)
 
         UploadMOFFile(gsDir & "\SharePerms.mof")
     End Sub

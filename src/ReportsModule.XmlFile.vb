@@ -79,9 +79,9 @@ Partial Module ReportsModule
                 gLBIReports.Add(oBIReport)
             Next
 
-            AddLine("XML file " & gsXMLFile & " (version " & gsXMLVer & "): " & giReportCount & " reports, " & giTotalSQL & " SQL objects, " & gLBIReports.Count & " Power BI reports.", 1)
+            AddLine("XML file " & gsXMLFile & " (version " & gsXMLVer & "): " & giReportCount & " reports, " & giTotalSQL & " SQL objects, " & gLBIReports.Count & " Power BI reports.", enumLogType.Information)
         Catch ex As Exception
-            AddLine("Error in ReadNewXMLFileFormat: " & ex.Message, 3)
+            AddLine("Error in ReadNewXMLFileFormat: " & ex.Message, enumLogType.Error)
         End Try
     End Sub
 

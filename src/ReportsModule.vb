@@ -53,7 +53,7 @@ Partial Module ReportsModule
             If (Not File.Exists(gsXMLFile) = True) Then
                 'Get path of XMl file same as startup Applicaiton path
                 gsXMLFile = Application.StartupPath & "\EvleMex.xml"
-                AddLine("Using Application Startup Path for xml file location", 1)
+                AddLine("Using Application Startup Path for xml file location", enumLogType.Information)
             End If
         End If
         ReadNewXMLFileFormat()
@@ -68,8 +68,8 @@ Partial Module ReportsModule
             frmMain.ShowDialog()
         Else
             frmMain.LoadComplete()
-            AddLine("Setup complete.", 1)
-            AddLine("Time: " & Now.ToString, 1)
+            AddLine("Setup complete.", enumLogType.Information)
+            AddLine("Time: " & Now.ToString, enumLogType.Information)
         End If
     End Sub
 
@@ -115,11 +115,11 @@ Partial Module ReportsModule
         If gbCreateReports Then
             CreateBIReports()
             'Set everything up for SRS
-            AddLine("gsSRSCount: " & gsSRSConnect.Count.ToString, 1)
+            AddLine("gsSRSCount: " & gsSRSConnect.Count.ToString, enumLogType.Information)
             ' Folders and reports are created once per configured SRS URL.
             For x = 0 To gsSRSConnect.Count - 1
 
-                AddLine("Creating reports on: " & gsSRSConnect(x), 1)
+                AddLine("Creating reports on: " & gsSRSConnect(x), enumLogType.Information)
 
                 ' This sets gbConnectedToRP, which decides whether reports are created on this
                 ' server.
@@ -146,14 +146,14 @@ Partial Module ReportsModule
         If sNotCreated <> "" Then
             'Display Which Reports Not Created
             MsgBox("Reports Not Created: " & sNotCreated, vbInformation, "Reports that need Data to be Captured")
-            AddLine("Reports Not Created: " & sNotCreated, 1)
+            AddLine("Reports Not Created: " & sNotCreated, enumLogType.Information)
         End If
 
-        AddLine("Setup complete.", 1)
-        AddLine("Time: " & Now.ToString, 1)
+        AddLine("Setup complete.", enumLogType.Information)
+        AddLine("Time: " & Now.ToString, enumLogType.Information)
     End Sub
     Public Sub SendTrackerData()
-        AddLine("Sending tracking", 1)
+        AddLine("Sending tracking", enumLogType.Information)
         Dim sSuccess As String
         msTracking = New TrackerData()
         'Tracker service data
@@ -192,9 +192,9 @@ Partial Module ReportsModule
             msTrackerWeb = New Tracker_Service()
             'Add this latest entry to the database 
             sSuccess = msTrackerWeb.AddSetupData(msTracking)
-            AddLine("Tracking Success: " & sSuccess, 1)
+            AddLine("Tracking Success: " & sSuccess, enumLogType.Information)
         Catch ex As Exception
-            AddLine("Tracker_Data not collected: " & ex.Message, 3)
+            AddLine("Tracker_Data not collected: " & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -221,11 +221,11 @@ Partial Module ReportsModule
                 OrganizeCreationofFolders()
             End If
             frmMain.IncrementProgress()
-            AddLine("Finish Setting up for Reports.", 1)
+            AddLine("Finish Setting up for Reports.", enumLogType.Information)
         End If
     End Sub
     Private Sub OrganizeCreationofFolders()
-        AddLine("Starting addition of SRS Folder for Ralrato Custom Reports", 1)
+        AddLine("Starting addition of SRS Folder for Ralrato Custom Reports", enumLogType.Information)
         Try
 
 
@@ -268,7 +268,7 @@ Partial Module ReportsModule
             CreateSRSFolder()
 
         Catch ex As Exception
-            AddLine("Error handler triggered in OrganizeCreationofFolders: " & ex.Message, 3)
+            AddLine("Error handler triggered in OrganizeCreationofFolders: " & ex.Message, enumLogType.Error)
             gbError = True
         End Try
     End Sub
@@ -304,15 +304,15 @@ Partial Module ReportsModule
                 For Each warning As ReportService2010.Warning In warnings
                     errMessage += warning.Message & vbCrLf
                 Next
-                AddLine(errMessage, 2)
+                AddLine(errMessage, enumLogType.Warning)
 
             Else
-                AddLine(sRDLFile & " SRS Report has been created.", 1)
+                AddLine(sRDLFile & " SRS Report has been created.", enumLogType.Information)
             End If
             Dim sReportPath As String = "/" & gsSRSFolder & "/" & gsParentFolder & "/" & sReportName
             SetReportDataSources(("/" & gsSRSFolder & "/" & gsParentFolder & "/" & sReportName))
         Catch ex As Exception
-            AddLine("Error handle triggered in CreateSRSReport." & ex.Message, 3)
+            AddLine("Error handle triggered in CreateSRSReport." & ex.Message, enumLogType.Error)
             gbError = True
         End Try
     End Sub
@@ -347,11 +347,11 @@ Partial Module ReportsModule
                 dataSources(0).Name = dscheck(0).Name
                 oRS2010.SetItemDataSources(sDSReference, dataSources)
             Catch ex As Exception
-                AddLine("There was no data source.", 1)
+                AddLine("There was no data source.", enumLogType.Information)
 
             End Try
         Catch ex As Exception
-            AddLine("Error handle triggered in SetReportDataSource:" & ex.Message, 3)
+            AddLine("Error handle triggered in SetReportDataSource:" & ex.Message, enumLogType.Error)
             gbError = True
         End Try
     End Sub
@@ -367,9 +367,9 @@ Partial Module ReportsModule
 
         Try
             oRS2010.SetProperties(sPath, items)
-            AddLine("Hide report: " & sPath, 1)
+            AddLine("Hide report: " & sPath, enumLogType.Information)
         Catch ex As SoapException
-            AddLine(ex.Detail.OuterXml, 3)
+            AddLine(ex.Detail.OuterXml, enumLogType.Error)
         End Try
     End Sub
     Private Sub SetParentFolder(ByVal sDS As String)
@@ -386,7 +386,7 @@ Partial Module ReportsModule
             gsParentDS = sDSHolder.Substring(0, pos)
             MsgBox(gsParentDS)
         Catch ex As Exception
-            AddLine("Error handle triggered in SetParentFolder." & ex.Message, 3)
+            AddLine("Error handle triggered in SetParentFolder." & ex.Message, enumLogType.Error)
         End Try
 
     End Sub
@@ -407,13 +407,13 @@ Partial Module ReportsModule
             End Try
             If bExists = False Then
                 oRS2010.CreateFolder(gsParentFolder, "/" & gsSRSFolder, Nothing)
-                AddLine("SRS " & gsParentFolder & "  created successfully.", 1)
+                AddLine("SRS " & gsParentFolder & "  created successfully.", enumLogType.Information)
             Else
-                AddLine("SRS " & gsParentFolder & " folder already exists.", 1)
+                AddLine("SRS " & gsParentFolder & " folder already exists.", enumLogType.Information)
             End If
 
         Catch ex As Exception
-            AddLine("Error handle triggered in CreateSRSFolder: " & ex.Message, 3)
+            AddLine("Error handle triggered in CreateSRSFolder: " & ex.Message, enumLogType.Error)
             gbError = True
         End Try
 
@@ -423,7 +423,7 @@ Partial Module ReportsModule
         Dim bConnected As Boolean = False
         Dim NewWebMethods As String
 
-        AddLine("Setting up SRS Credentials", 1)
+        AddLine("Setting up SRS Credentials", enumLogType.Information)
         Try
             ' Set before the call and cleared in the catch, so it stays true only if
             ' GetSystemPermissions succeeds.
@@ -435,7 +435,7 @@ Partial Module ReportsModule
             ' A lightweight authenticated call used only to prove the URL and credentials work.
             oRS2010.GetSystemPermissions()
         Catch ex As Exception
-            AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, 3)
+            AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, enumLogType.Error)
             bConnected = False
         End Try
         If bConnected Then
@@ -447,19 +447,19 @@ Partial Module ReportsModule
                 Try
                     NewWebMethods = gsSRSConnect(j)
                     NewWebMethods = NewWebMethods.Replace("https:", "http:")
-                    AddLine("Trying http: " & NewWebMethods, 1)
+                    AddLine("Trying http: " & NewWebMethods, enumLogType.Information)
                     oRS2010.Url = NewWebMethods
                     oRS2010.Credentials = System.Net.CredentialCache.DefaultCredentials
                     oRS2010.GetSystemPermissions()
                     bConnected = True
                     gbConnectedToRP = True
                 Catch ex As Exception
-                    AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, 3)
+                    AddLine("Error when connecting to SRS URL: " & gsSRSConnect(j) & " " & ex.Message, enumLogType.Error)
                 End Try
             End If
             If Not bConnected Then
-                AddLine("Unable to connect to SSRS on reporting point: " & gsSRSConnect(j) & ". REPORTS WILL NOT BE CREATED.", 2)
-                AddLine("If Unable to connect to SSRS Error message is displayed the error is likely to be related to Name resolution, Firewall issue or access rights. Please confirm that all items are working correctly from the site server. A quick test to confirm access is to use internet explorer and browse to http://<Your FQDN of you SSRS server>/ReportServer for example http://ssrs.ralrato.com/Reportserver", 2)
+                AddLine("Unable to connect to SSRS on reporting point: " & gsSRSConnect(j) & ". REPORTS WILL NOT BE CREATED.", enumLogType.Warning)
+                AddLine("If Unable to connect to SSRS Error message is displayed the error is likely to be related to Name resolution, Firewall issue or access rights. Please confirm that all items are working correctly from the site server. A quick test to confirm access is to use internet explorer and browse to http://<Your FQDN of you SSRS server>/ReportServer for example http://ssrs.ralrato.com/Reportserver", enumLogType.Warning)
                 MsgBox("Unable to connect to SSRS on reporting point: " & gsSRSConnect(j) & ". REPORTS WILL NOT BE CREATED. Please see log file.")
                 gbConnectedToRP = False
             End If
@@ -493,16 +493,16 @@ Partial Module ReportsModule
                         ' bound equals the number found, e.g. two URIs give indexes 1 and 2.
                         ReDim Preserve gsReportServerURI(iURICount)
                         gsReportServerURI(iURICount) = oProp1.value2.ToString
-                        AddLine("Report Server URI: " & gsReportServerURI(iURICount), 1)
+                        AddLine("Report Server URI: " & gsReportServerURI(iURICount), enumLogType.Information)
                     End If
                 Next
             Next
 
 
-            AddLine("SSRS Server: " & gsSRSServer, 1)
-            AddLine("Base folder: " & gsSRSFolder, 1)
+            AddLine("SSRS Server: " & gsSRSServer, enumLogType.Information)
+            AddLine("Base folder: " & gsSRSFolder, enumLogType.Information)
         Catch
-            AddLine("Error handler triggered in GetBaseFolder.", 3)
+            AddLine("Error handler triggered in GetBaseFolder.", enumLogType.Error)
             gbError = True
         End Try
 
@@ -546,7 +546,7 @@ Partial Module ReportsModule
         writer.WriteLine("};")
         writer.WriteLine("")
         writer.Close()
-        AddLine("App Mof file written", 1)
+        AddLine("App Mof file written", enumLogType.Information)
     End Sub
 
 End Module

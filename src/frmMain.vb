@@ -32,7 +32,7 @@ Public Class frmMain
         ' non-empty name means a licence key came with the setup, so the import page is skipped.
         If gsCompanyName <> "" Then
             If ParseInfoFromLicenseKey() = True Then
-                AddLine("LK was embeded in the Setup", 1)
+                AddLine("LK was embeded in the Setup", enumLogType.Information)
                 LoadOptions()
                 pnlSplash.Visible = False
                 pnl0.Visible = False
@@ -133,7 +133,7 @@ Public Class frmMain
                 sPath = reg.GetValue("Installation Directory")
             End If
         Catch ex As Exception
-            AddLine("Error: Finding Installation Directory: " & ex.Message, 3)
+            AddLine("Error: Finding Installation Directory: " & ex.Message, enumLogType.Error)
             'Continue
         End Try
 
@@ -152,7 +152,7 @@ Public Class frmMain
                             gsSMSDefMof = sPath + "\inboxes\clifiles.src\hinv\configuration.mof"
                         End If
                     Catch ex As Exception
-                        AddLine("Error In frmoptions: " & ex.Message, 3)
+                        AddLine("Error In frmoptions: " & ex.Message, enumLogType.Error)
                         'continue processing
                     End Try
 
@@ -164,7 +164,7 @@ Public Class frmMain
             End Select
 
         Catch ex As Exception
-            AddLine("Error in frmOptions_Load: " & ex.Message, 3)
+            AddLine("Error in frmOptions_Load: " & ex.Message, enumLogType.Error)
             'continue processing
         End Try
 
@@ -173,18 +173,18 @@ Public Class frmMain
     Private Sub cmdNext1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdNext1.Click
 
         gbEditMOF = chkEditMof.Checked
-        AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, 1)
+        AddLine("MOF chosen to be edited: " & chkEditMof.Checked.ToString, enumLogType.Information)
         gbCreateReports = chkReports.Checked
-        AddLine("Reports chosen to be created: " & chkReports.Checked.ToString, 1)
+        AddLine("Reports chosen to be created: " & chkReports.Checked.ToString, enumLogType.Information)
         ' chkNoRBAC starts checked in the designer. LoadOptions clears it only for CM07, so for
         ' CM12, CM12R2 and CM16 the version becomes CM12 unless the user unchecks it. Later steps
         ' read the changed gsSCCMVer.
         If chkNoRBAC.Checked = True Then
             gsSCCMVer = "CM12"
-            AddLine("Non-RBAC reports have been chosen to be installed.", 1)
+            AddLine("Non-RBAC reports have been chosen to be installed.", enumLogType.Information)
         End If
         gbCreatePackage = chkCreatePackage.Checked
-        AddLine("Package chosen to be created: " & chkCreatePackage.Checked.ToString, 1)
+        AddLine("Package chosen to be created: " & chkCreatePackage.Checked.ToString, enumLogType.Information)
 
         '**** Load file
         ReadNewXMLFileFormat()
@@ -300,7 +300,7 @@ Public Class frmMain
         For i = 0 To lstSRSConnect.CheckedItems.Count - 1
             ReDim Preserve gsSRSConnect(i)
             gsSRSConnect(i) = lstSRSConnect.CheckedItems.Item(i) + "/ReportService2010.asmx"
-            AddLine("SRS Connect: " & gsSRSConnect(i), 1)
+            AddLine("SRS Connect: " & gsSRSConnect(i), enumLogType.Information)
             bOneChecked = True
         Next
 
@@ -319,7 +319,7 @@ Public Class frmMain
         RemoveFolder()
         'Power BI Check
         If gLBIReports.Count > 0 Then
-            AddLine("glBIReportCount: " & gLBIReports.Count.ToString, 1)
+            AddLine("glBIReportCount: " & gLBIReports.Count.ToString, enumLogType.Information)
             LoadBI()
             pnl7.Left = 3
             pnl7.Top = 12
@@ -427,7 +427,7 @@ Public Class frmMain
             Next
 
         Catch ex As Exception
-            AddLine("Error in WriteBIReports: " & ex.Message, 3)
+            AddLine("Error in WriteBIReports: " & ex.Message, enumLogType.Error)
 
             'continue processing
         End Try
@@ -828,7 +828,7 @@ Public Class frmMain
     Private Sub cmdFinish_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdFinish.Click
         ' The tracker data is sent before the final log line and exit.
         SendTrackerData()
-        AddLine("Install completed successfully.", 1)
+        AddLine("Install completed successfully.", enumLogType.Information)
         Application.Exit()
     End Sub
 
