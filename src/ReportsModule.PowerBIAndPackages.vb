@@ -49,13 +49,13 @@ Partial Module ReportsModule
             AddLine("....Uploading: " & sReportName, enumLogType.Information)
             frmMain.IncrementProgress()
             Try
-                Dim httpWebRequest29 = DirectCast(WebRequest.Create("http://" & msCurrServer &
+                Dim deleteRequest = DirectCast(WebRequest.Create("http://" & msCurrServer &
                                                                     "/reports/api/v2.0/CatalogItems(Path='/ConfigMgr_" & msSiteCode & "/" & sReportFolder & "/" & sReportName & "')"), HttpWebRequest)
 
-                httpWebRequest29.Method = "Delete"
-                httpWebRequest29.UseDefaultCredentials = True
-                Dim httpResponse29 = DirectCast(httpWebRequest29.GetResponse(), HttpWebResponse)
-                httpResponse29.Close()
+                deleteRequest.Method = "Delete"
+                deleteRequest.UseDefaultCredentials = True
+                Dim deleteResponse = DirectCast(deleteRequest.GetResponse(), HttpWebResponse)
+                deleteResponse.Close()
             Catch ex As Exception
                 AddLine("Error deleting report: " & ex.Message, enumLogType.Information)
                 ' An error's response holds its connection too, as the one above does.
@@ -68,12 +68,12 @@ Partial Module ReportsModule
             httpWebRequest.CookieContainer = New CookieContainer()
             httpWebRequest.UseDefaultCredentials = True
             ' read bytes from report file
-            Dim lyReport As Byte() = File.ReadAllBytes(gsDir & "\Power BI\Report Server\" & sReportName & ".pbix")
+            Dim bytReport As Byte() = File.ReadAllBytes(gsDir & "\Power BI\Report Server\" & sReportName & ".pbix")
 
             Using streamWriter = New StreamWriter(httpWebRequest.GetRequestStream())
                 Dim values = New With {
                   .Name = sReportName & ".pbix",
-                  .Content = Convert.ToBase64String(lyReport),
+                  .Content = Convert.ToBase64String(bytReport),
                   .Path = "/ConfigMgr_" & msSiteCode & "/" & sReportFolder,
                   .ContentType = ""}
 
@@ -99,18 +99,18 @@ Partial Module ReportsModule
 
         Try
             If msCurrServer.Trim.ToUpper = My.Computer.Name.Trim.ToUpper Then
-                Dim regKeyCloud As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
-                Dim otherKey As RegistryKey = regKeyCloud.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
+                Dim regKeyView32 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry32)
+                Dim pbirsKey32 As RegistryKey = regKeyView32.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
-                If otherKey IsNot Nothing Then
+                If pbirsKey32 IsNot Nothing Then
                     AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                     lReturnValue = True
                     Return lReturnValue
                 Else
-                    Dim regKeyCloud2 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
-                    Dim otherKey2 As RegistryKey = regKeyCloud2.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
+                    Dim regKeyView64 As RegistryKey = RegistryKey.OpenBaseKey(RegistryHive.LocalMachine, RegistryView.Registry64)
+                    Dim pbirsKey64 As RegistryKey = regKeyView64.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
-                    If otherKey2 IsNot Nothing Then
+                    If pbirsKey64 IsNot Nothing Then
 
                         AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                         lReturnValue = True
@@ -121,18 +121,18 @@ Partial Module ReportsModule
                 AddLine("Power BI does not exist on: " & msCurrServer, enumLogType.Information)
                 lReturnValue = False
             Else
-                Dim regKeyCloud As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry32)
-                Dim otherKey As RegistryKey = regKeyCloud.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
+                Dim regKeyView32 As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry32)
+                Dim pbirsKey32 As RegistryKey = regKeyView32.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
-                If otherKey IsNot Nothing Then
+                If pbirsKey32 IsNot Nothing Then
                     AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                     lReturnValue = True
                     Return lReturnValue
                 Else
-                    Dim regKeyCloud2 As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry64)
-                    Dim otherKey2 As RegistryKey = regKeyCloud2.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
+                    Dim regKeyView64 As RegistryKey = RegistryKey.OpenRemoteBaseKey(RegistryHive.LocalMachine, msCurrServer, RegistryView.Registry64)
+                    Dim pbirsKey64 As RegistryKey = regKeyView64.OpenSubKey("SOFTWARE\Microsoft\Microsoft SQL Server\PBIRS", True)
 
-                    If otherKey2 IsNot Nothing Then
+                    If pbirsKey64 IsNot Nothing Then
 
                         AddLine("Power BI exists on: " & msCurrServer, enumLogType.Information)
                         lReturnValue = True

@@ -537,7 +537,7 @@ Partial Module ReportsModule
             sCount = "if getdate() > '" & gsExpiryDate & "' select 'Ralrato Reporting has expired, Please contact Ralrato.' Else "
         End If
 
-        mConn = New SqlConnection(msgoConnectionString)
+        mConn = New SqlConnection(msConnectionString)
 
         ' The existing scalar function is dropped first so the create does not fail on a rerun.
         ' Only type 'FN' is matched.

@@ -7,7 +7,7 @@ Partial Module ReportsModule
         Dim Result As MsgBoxResult = MsgBoxResult.Yes
 
         Try
-            mConn = New SqlConnection(msgoConnectionString)
+            mConn = New SqlConnection(msConnectionString)
             If mConn.State <> ConnectionState.Open Then
                 mConn.Open()
             End If
@@ -84,29 +84,29 @@ Partial Module ReportsModule
     End Sub
     Public Sub DetermineSCCMVersion()
         Dim sSQL As String = ""
-        Dim Obj = Nothing
-        Dim obj1 As Object = Nothing
+        Dim oResults = Nothing
+        Dim oResult As Object = Nothing
         Dim strVersion As String = ""
         Dim lVersion As Integer
         Dim oItem As Object
         Dim sMajor As String
         Try
             sSQL = "Select Version from sms_site"
-            Obj = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
+            oResults = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
             ' If several rows come back, the last one wins.
-            For Each obj1 In Obj
-                strVersion = obj1.version
+            For Each oResult In oResults
+                strVersion = oResult.version
             Next
             ' sms_siteandsubsites is queried only when sms_site gave no version.
             If strVersion = "" Then
                 sSQL = "Select version from sms_siteandsubsites"
-                Obj = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
-                For Each obj1 In Obj
-                    strVersion = obj1.version
+                oResults = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
+                For Each oResult In oResults
+                    strVersion = oResult.version
                 Next
             End If
             AddLine("Version of CM: " & strVersion, enumLogType.Information)
-            Obj = Nothing
+            oResults = Nothing
             ' An empty version makes Substring throw; the catch below logs it and gsSCCMVer keeps
             ' its earlier value.
             sMajor = strVersion.Substring(0, 1)
@@ -119,23 +119,23 @@ Partial Module ReportsModule
                 Case "5" ' CM12 vNext R2 or vNext R3 - Adding all versions to simplify process for customer with 100+ versions of SCCM
                     gsSCCMVer = "CM12"
                     sSQL = "Select BuildNumber from sms_site"
-                    Obj = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
-                    For Each obj1 In Obj
-                        strVersion = obj1.buildnumber
+                    oResults = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
+                    For Each oResult In oResults
+                        strVersion = oResult.buildnumber
                     Next
                     ' A non-numeric build leaves lVersion at 0, which the feature check below
                     ' treats as CM12R2.
                     If IsNumeric(strVersion) Then
                         lVersion = CInt(strVersion)
                     End If
-                    Obj = Nothing
+                    oResults = Nothing
                     If WMIClassExists("SMS_FeatureExtension") Then
                         sSQL = "SELECT * FROM SMS_FeatureExtension WHERE FeatureId='1D4E9459-1A0C-4A8F-8F47-4010AAA8F9FC' AND IsExposed='1'"
-                        Obj = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
+                        oResults = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
 
                         ' gsSCCMVer changes only if the feature row exists and is exposed; with no
                         ' row it stays CM12. Build 8325 or higher gives CM16.
-                        For Each oItem In Obj
+                        For Each oItem In oResults
                             If lVersion > 8324 Then
                                 gsSCCMVer = "CM16"
                             Else
@@ -144,9 +144,9 @@ Partial Module ReportsModule
                         Next
                     Else
                         sSQL = "Select BuildNumber from sms_site"
-                        Obj = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
-                        For Each obj1 In Obj
-                            strVersion = obj1.buildnumber
+                        oResults = goConnection.ExecQuery(sSQL, , wbemFlagReturnImmediately)
+                        For Each oResult In oResults
+                            strVersion = oResult.buildnumber
                         Next
                         If IsNumeric(strVersion) Then
                             lVersion = CInt(strVersion)
@@ -159,7 +159,7 @@ Partial Module ReportsModule
                             End If
                         End If
                     End If
-                    Obj = Nothing
+                    oResults = Nothing
             End Select
             AddLine("This is:" & gsSCCMVer, enumLogType.Information)
 

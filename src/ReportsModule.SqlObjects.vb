@@ -186,9 +186,9 @@ Partial Module ReportsModule
 
             For i = 1 To giReportCount
 
-                If sReport = gsListOfReports(i).sName Then
+                If sReport = gsListofReports(i).sName Then
                     AddLine("Creating SP's for: " & sReport, enumLogType.Information)
-                    With gsListOfReports(i)
+                    With gsListofReports(i)
                         ' A report's SQL objects sit in goSQL from iSQLEntryPoint for iNumSQL
                         ' entries. A count of zero creates none.
                         For j = .iSQLEntryPoint To .iSQLEntryPoint + .iNumSQL - 1
@@ -199,31 +199,31 @@ Partial Module ReportsModule
                     End With
                     If gbCreateReports Then
                         AddLine("Creating Report: " & sReport, enumLogType.Information)
-                        gsParentFolder = gsListOfReports(i).sCategory
-                        CreateSRSReport(gsListOfReports(i).sRDL, gsListOfReports(i).sName)
+                        gsParentFolder = gsListofReports(i).sCategory
+                        CreateSRSReport(gsListofReports(i).sRDL, gsListofReports(i).sName)
                     End If
 
                     ' Later entries sharing a nonzero iLink are linked reports. They are deployed
                     ' into the primary report's gsParentFolder and then hidden. Only entries after
                     ' i are searched.
-                    If gsListOfReports(i).iLink > 0 Then
+                    If gsListofReports(i).iLink > 0 Then
                         AddLine("Creating Linked Report", enumLogType.Information)
                         For j = (i + 1) To giReportCount
-                            If gsListOfReports(i).iLink = gsListOfReports(j).iLink Then
-                                With gsListOfReports(j)
+                            If gsListofReports(i).iLink = gsListofReports(j).iLink Then
+                                With gsListofReports(j)
 
                                     For h = .iSQLEntryPoint To .iSQLEntryPoint + .iNumSQL - 1
                                         Dim sType As String
                                         sType = goSQL(h).sType
-                                        AddLine("Creating SP's for: " & gsListOfReports(j).sName, enumLogType.Information)
+                                        AddLine("Creating SP's for: " & gsListofReports(j).sName, enumLogType.Information)
                                         CreateSQL(h, sType)
                                     Next
                                 End With
                                 If gbCreateReports Then
-                                    AddLine("Creating: " & gsListOfReports(j).sName, enumLogType.Information)
-                                    AddLine("Link: " & gsListOfReports(i).iLink.ToString + " " + gsListOfReports(j).iLink.ToString, enumLogType.Information)
-                                    CreateSRSReport(gsListOfReports(j).sRDL, gsListOfReports(j).sName)
-                                    HideReport("/" & gsSRSFolder & "/" & gsParentFolder & "/" & gsListOfReports(j).sName)
+                                    AddLine("Creating: " & gsListofReports(j).sName, enumLogType.Information)
+                                    AddLine("Link: " & gsListofReports(i).iLink.ToString + " " + gsListofReports(j).iLink.ToString, enumLogType.Information)
+                                    CreateSRSReport(gsListofReports(j).sRDL, gsListofReports(j).sName)
+                                    HideReport("/" & gsSRSFolder & "/" & gsParentFolder & "/" & gsListofReports(j).sName)
                                 End If
                             End If
                         Next
@@ -254,7 +254,7 @@ Partial Module ReportsModule
                 sReturn = "if getdate() > '" & gsExpiryDate & "' select 'Ralrato Reporting has expired, Please contact Ralrato.' Else "
             End If
 
-            mConn = New SqlConnection(msgoConnectionString)
+            mConn = New SqlConnection(msConnectionString)
             Dim sName As String
             Dim sTyp As String
             sName = goSQL(iPos).sName
@@ -366,16 +366,16 @@ Partial Module ReportsModule
 
         End If
 
-        mConn = New SqlConnection(msgoConnectionString)
+        mConn = New SqlConnection(msConnectionString)
         ExecuteSQLStmt(sSql, "Security on synonyms")
     End Sub
 
     Public Sub GetDatabaseName()
         Dim server As String = Nothing
-        Dim role As String
+        Dim sSiteObject As String
         Dim iLength As Integer
-        Dim I1 As Integer
-        Dim g As String
+        Dim i As Integer
+        Dim sChar As String
         Dim sState As String
 
         Dim sQuery As Object
@@ -388,37 +388,37 @@ Partial Module ReportsModule
 
         For Each oItem In oItems
 
-            role = oItem.siteobject
-            iLength = role.Length
+            sSiteObject = oItem.siteobject
+            iLength = sSiteObject.Length
             sState = "End"
 
             ' Scans the site object from the right. Trailing backslashes are skipped, the
             ' characters up to the next backslash form the database name, further backslashes are
             ' skipped, and everything back to the nearest "]" forms the server. Example:
             ' "x]\\SRV\DB" gives msDB "DB" and gsServer "SRV".
-            For I1 = iLength - 1 To 0 Step -1
-                g = role.Substring(I1, 1)
-                If g <> "\" Or sState = "Bracket" Then
+            For i = iLength - 1 To 0 Step -1
+                sChar = sSiteObject.Substring(i, 1)
+                If sChar <> "\" Or sState = "Bracket" Then
                     Select Case sState
                         Case "End"
                             sState = "DB"
-                            server = g
+                            server = sChar
                         Case "DB"
-                            server = g & server
+                            server = sChar & server
                         Case "Middle"
                             sState = "Bracket"
-                            server = g
+                            server = sChar
                         Case "Bracket"
 
-                            If g = "]" Then
+                            If sChar = "]" Then
                                 iLength = 0
                                 ' Leading backslashes gathered in the Bracket state are dropped
                                 ' here, so "\\SRV" becomes "SRV".
-                                For I2 As Integer = 0 To server.Length - 1
-                                    g = server.Substring(I2, 1)
-                                    If g <> "\" Then Exit For
+                                For j As Integer = 0 To server.Length - 1
+                                    sChar = server.Substring(j, 1)
+                                    If sChar <> "\" Then Exit For
                                     iLength = iLength + 1
-                                Next I2
+                                Next j
                                 gsServer = server.Substring(iLength)
                                 AddLine("Report Server: " & gsServer, enumLogType.Information)
                                 ' Leaves only the character scan. With several matching site
@@ -426,7 +426,7 @@ Partial Module ReportsModule
                                 ' "]" is found, gsServer keeps its earlier value.
                                 Exit For
                             Else
-                                server = g + server
+                                server = sChar + server
 
                             End If
                     End Select
@@ -454,9 +454,9 @@ Partial Module ReportsModule
         ' 1433 is the SQL Server default port and is left out. Any other port uses the
         ' "server,port" form.
         If gsPort <> "1433" Then
-            msgoConnectionString = "Server=" & gsServer & "," & gsPort & ";Database=" & msDB & "; Trusted_Connection=True;"
+            msConnectionString = "Server=" & gsServer & "," & gsPort & ";Database=" & msDB & "; Trusted_Connection=True;"
         Else
-            msgoConnectionString = "Server=" & gsServer & ";Database=" & msDB & "; Trusted_Connection=True;"
+            msConnectionString = "Server=" & gsServer & ";Database=" & msDB & "; Trusted_Connection=True;"
         End If
 
     End Sub
@@ -475,9 +475,9 @@ Partial Module ReportsModule
             If gdExpiryDate <> #12:00:00 AM# Then
                 sReturn = "if getdate() > '" & gsExpiryDate & "' select 'Ralrato Reporting has expired, Please contact Ralrato.' Else "
             End If
-            mConn = New SqlConnection(msgoConnectionString)
+            mConn = New SqlConnection(msConnectionString)
 
-            With gsListOfReports(i)
+            With gsListofReports(i)
 
                 ' Create prompt dataset SP's if required
                 If .iNumPrompts > 0 Then
@@ -548,7 +548,7 @@ Partial Module ReportsModule
     Private Sub GrantExecute(ByVal bPrompt As Boolean, ByVal i As Integer)
         Dim sSql As String = Nothing
 
-        With gsListOfReports(i)
+        With gsListofReports(i)
 
             If bPrompt = False Then
                 If gsSCCMVer = "CM07" Then
@@ -593,7 +593,7 @@ Partial Module ReportsModule
         If mConn.State = ConnectionState.Open Then
             mConn.Close()
         End If
-        mConn.ConnectionString = msgoConnectionString
+        mConn.ConnectionString = msConnectionString
         mConn.Open()
         mcmd = New SqlCommand(sql, mConn)
 
@@ -619,7 +619,7 @@ Partial Module ReportsModule
             If mConn.State = ConnectionState.Open Then
                 mConn.Close()
             End If
-            mConn.ConnectionString = msgoConnectionString
+            mConn.ConnectionString = msConnectionString
             mConn.Open()
 
             mcmd = New SqlCommand(sSql, mConn)
@@ -642,7 +642,7 @@ Partial Module ReportsModule
 
     Private Sub CheckForSPExistance(ByVal bPrompt As Boolean, ByVal i As Integer)
         Dim sSql As String = Nothing
-        With gsListOfReports(i)
+        With gsListofReports(i)
 
             If bPrompt Then
                 sSql = "IF EXISTS (SELECT name FROM sysobjects WHERE name = '" & gsPromptText & "' AND type = 'P') DROP PROCEDURE " & gsPromptText
@@ -664,13 +664,13 @@ Partial Module ReportsModule
         Try
 
             AddLine("Starting GetSQLVersion", enumLogType.Information)
-            mConn = New SqlConnection(msgoConnectionString)
+            mConn = New SqlConnection(msConnectionString)
             sSql = "Select @@Version"
             If mConn.State = ConnectionState.Open Then
                 mConn.Close()
             End If
 
-            mConn.ConnectionString = msgoConnectionString
+            mConn.ConnectionString = msConnectionString
             mConn.Open()
 
             mcmd = New SqlCommand(sSql, mConn)
@@ -704,7 +704,7 @@ Partial Module ReportsModule
             sReturn = "Begin "
         End If
 
-        mConn = New SqlConnection(msgoConnectionString)
+        mConn = New SqlConnection(msConnectionString)
 
         CheckForFNExistance(sReportName)
 

@@ -16,7 +16,7 @@ Partial Module ReportsModule
     Private msNameHolder1 As String
     Private msSiteCode As String
     Private mbDataToBeCaptured As Boolean
-    Private msgoConnectionString As String
+    Private msConnectionString As String
     Private mConn As SqlConnection = Nothing
     Private mcmd As SqlCommand = Nothing
     Private mbCreated As Boolean

@@ -116,7 +116,7 @@
         '
         'PictureBox2
         '
-        Me.PictureBox2.Image = My.Resources.Resources.e
+        Me.PictureBox2.Image = My.Resources.Resources.Logo
         Me.PictureBox2.Location = New System.Drawing.Point(498, 3)
         Me.PictureBox2.Name = "PictureBox2"
         Me.PictureBox2.Size = New System.Drawing.Size(80, 60)
@@ -219,7 +219,7 @@
         '
         'PictureBox1
         '
-        Me.PictureBox1.Image = My.Resources.Resources.e
+        Me.PictureBox1.Image = My.Resources.Resources.Logo
         Me.PictureBox1.Location = New System.Drawing.Point(498, 3)
         Me.PictureBox1.Name = "PictureBox1"
         Me.PictureBox1.Size = New System.Drawing.Size(80, 60)
@@ -407,7 +407,7 @@
         '
         'PictureBox4
         '
-        Me.PictureBox4.Image = My.Resources.Resources.e
+        Me.PictureBox4.Image = My.Resources.Resources.Logo
         Me.PictureBox4.Location = New System.Drawing.Point(498, 3)
         Me.PictureBox4.Name = "PictureBox4"
         Me.PictureBox4.Size = New System.Drawing.Size(80, 60)
@@ -619,7 +619,7 @@
         '
         'PictureBox3
         '
-        Me.PictureBox3.Image = My.Resources.Resources.e
+        Me.PictureBox3.Image = My.Resources.Resources.Logo
         Me.PictureBox3.Location = New System.Drawing.Point(511, 12)
         Me.PictureBox3.Name = "PictureBox3"
         Me.PictureBox3.Size = New System.Drawing.Size(80, 60)
@@ -723,8 +723,8 @@
         '
         'pic7
         '
-        Me.pic7.Image = My.Resources.Resources.e
-        Me.pic7.InitialImage = My.Resources.Resources.e
+        Me.pic7.Image = My.Resources.Resources.Logo
+        Me.pic7.InitialImage = My.Resources.Resources.Logo
         Me.pic7.Location = New System.Drawing.Point(511, 0)
         Me.pic7.Name = "pic7"
         Me.pic7.Size = New System.Drawing.Size(58, 49)

@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 
 Public Class frmMain
     Private mbMOFExists As Boolean = True
-    Dim mivalue As Integer
+    Dim miProgressValue As Integer
 
     Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
@@ -698,7 +698,7 @@ Public Class frmMain
 
     End Sub
 
-    Private Sub ViewList_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvReports.NodeMouseClick
+    Private Sub tvReports_NodeMouseClick(ByVal sender As Object, ByVal e As System.Windows.Forms.TreeNodeMouseClickEventArgs) Handles tvReports.NodeMouseClick
 
         Dim myNode As TreeNode
 
@@ -791,8 +791,8 @@ Public Class frmMain
             ' The value is set before the counter advances, so the first call shows 0. Example:
             ' with Maximum 5, three calls leave Value at 2. Going past Maximum throws, and the
             ' Catch swallows it.
-            prgBar.Value = mivalue
-            mivalue = mivalue + 1
+            prgBar.Value = miProgressValue
+            miProgressValue = miProgressValue + 1
             lblDescription.Text = "Please wait. This may take a few minutes."
             Me.Refresh()
             lblDescription.Refresh()

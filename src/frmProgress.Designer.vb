@@ -84,7 +84,7 @@ Partial Class frmProgress
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.BackgroundImage = My.Resources.Resources.e
+        Me.BackgroundImage = My.Resources.Resources.Logo
         Me.BackgroundImageLayout = System.Windows.Forms.ImageLayout.Zoom
         Me.ClientSize = New System.Drawing.Size(624, 404)
         Me.Controls.Add(Me.cmdCancel)

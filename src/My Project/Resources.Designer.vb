@@ -17,11 +17,11 @@ Namespace My.Resources
             End Get
         End Property
 
-        ''' <summary>The banner image shown on each wizard page (a blank placeholder, kept in the resx as a
+        ''' <summary>The logo shown at the top right of each wizard page (a blank placeholder, kept in the resx as a
         ''' base64 PNG so the resource stays a string).</summary>
-        Friend ReadOnly Property e() As Global.System.Drawing.Bitmap
+        Friend ReadOnly Property Logo() As Global.System.Drawing.Bitmap
             Get
-                Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("e"))))
+                Return New Global.System.Drawing.Bitmap(New Global.System.IO.MemoryStream(Global.System.Convert.FromBase64String(ResourceManager.GetString("Logo"))))
             End Get
         End Property
     End Module

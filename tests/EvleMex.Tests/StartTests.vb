@@ -85,7 +85,7 @@ Public Class StartTests
         Assert.Equal(sHost, gsServer)
         Assert.Equal("CM_PS1", GetPrivate(GetType(ReportsModule), "msDB"))
         Assert.Equal("1433", gsPort)
-        Assert.Equal("Server=" & sHost & ";Database=CM_PS1; Trusted_Connection=True;", GetPrivate(GetType(ReportsModule), "msgoConnectionString"))
+        Assert.Equal("Server=" & sHost & ";Database=CM_PS1; Trusted_Connection=True;", GetPrivate(GetType(ReportsModule), "msConnectionString"))
         Assert.Equal("ConfigMgr_PS1", gsSRSFolder)
         Assert.Equal(sHost, gsSRSServer)
         Assert.Equal("http://" & sHost & "/ReportServer", gsReportServerURI(1))
@@ -114,6 +114,6 @@ Public Class StartTests
         CollectAllInfoRequired()
 
         Assert.Equal("14330", gsPort)
-        Assert.Equal("Server=" & Environment.MachineName & ",14330;Database=CM_PS1; Trusted_Connection=True;", GetPrivate(GetType(ReportsModule), "msgoConnectionString"))
+        Assert.Equal("Server=" & Environment.MachineName & ",14330;Database=CM_PS1; Trusted_Connection=True;", GetPrivate(GetType(ReportsModule), "msConnectionString"))
     End Sub
 End Class
