@@ -144,9 +144,9 @@ Module GeneralModule
     Sub CheckLogfile(ByVal logsize As Long)
         Dim oldfile As String
         oldfile = gsLogFileName
-        Dim lenplus1 As FileInfo
-        lenplus1 = New FileInfo(gsLogFileName)
-        If lenplus1.Length > logsize Then
+        Dim oLogFile As FileInfo
+        oLogFile = New FileInfo(gsLogFileName)
+        If oLogFile.Length > logsize Then
             oldfile = oldfile.Remove(oldfile.Length - 1) + "_"
             Call New FileInfo(oldfile).Delete()
             Dim f As FileInfo

@@ -9,13 +9,10 @@ Partial Module ReportsModule
         ' start line of the Share Permissions section written below, not of the Local
         ' Administrator section, so both sections are skipped or written together.
         If CheckMOFforEdit("Ralrato - Start Share Permissions") Then Exit Sub
-        Dim FILE_NAME As String
-        FILE_NAME = msPathToEdit
-
         ' Opened in append mode, so the sections land at the end of the file named by
         ' msPathToEdit. The constructor sits outside the Try, so a failure to open the file goes
         ' to the caller instead of the handler below.
-        Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
+        Dim objectWriter As New System.IO.StreamWriter(msPathToEdit, True)
         Try
             objectWriter.WriteLine("")
             objectWriter.WriteLine("// Ralrato - Start Local Administrator")
@@ -59,10 +56,8 @@ Partial Module ReportsModule
         ' Skipped when CheckMOFforEdit returns True for the start marker written below, which
         ' keeps a rerun from appending a second copy.
         If CheckMOFforEdit("Ralrato - Start Ralrato SQL 2008") Then Exit Sub
-        Dim FILE_NAME As String
-        FILE_NAME = msPathToEdit
         ' As in AddLocalAdminEdit, an open failure here is not caught by this procedure's handler.
-        Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
+        Dim objectWriter As New System.IO.StreamWriter(msPathToEdit, True)
 
         Try
             objectWriter.WriteLine("")
@@ -97,10 +92,7 @@ Partial Module ReportsModule
         ' This section writes no "Start" marker line, so the duplicate check matches the class
         ' declaration written below.
         If CheckMOFforEdit("Class ES_ComputerSystem") Then Exit Sub
-        Dim FILE_NAME As String
-        FILE_NAME = msPathToEdit
-
-        Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
+        Dim objectWriter As New System.IO.StreamWriter(msPathToEdit, True)
 
         Try
             objectWriter.WriteLine("")
@@ -142,9 +134,7 @@ Partial Module ReportsModule
     Private Sub EditShareMOF()
         ' As in EditCSMOF, the text checked is the start of the class line written below.
         If CheckMOFforEdit("Class ES_Shares") Then Exit Sub
-        Dim FILE_NAME As String
-        FILE_NAME = msPathToEdit
-        Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
+        Dim objectWriter As New System.IO.StreamWriter(msPathToEdit, True)
         Try
             AddLine("Starting Shares Edit", enumLogType.Information)
             objectWriter.WriteLine("")
@@ -179,11 +169,9 @@ Partial Module ReportsModule
         ' Logged before the duplicate check, so it appears even when the edit is skipped.
         AddLine("Start WEI MOF edit.", enumLogType.Information)
         If CheckMOFforEdit("class ES_WEI") Then Exit Sub
-        Dim FILE_NAME As String
-        FILE_NAME = msPathToEdit
         ' There is no Try in this procedure, so an open or write failure goes to the caller, where
         ' WEIMOFEdit's handler logs it.
-        Dim objectWriter As New System.IO.StreamWriter(FILE_NAME, True)
+        Dim objectWriter As New System.IO.StreamWriter(msPathToEdit, True)
         objectWriter.WriteLine("")
         objectWriter.WriteLine("//----------------------------------------------------")
         objectWriter.WriteLine("// Ralrato Windows Experience Index View")

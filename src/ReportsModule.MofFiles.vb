@@ -1,11 +1,9 @@
 Option Strict Off
 Option Explicit On
-Imports System
 Imports System.IO
 Imports System.Reflection
 Imports System.Configuration
 Imports System.Data.SqlClient
-Imports System.IO.StreamWriter
 Imports System.Security.Cryptography
 
 Partial Module ReportsModule

@@ -14,7 +14,7 @@ Partial Module ReportsModule
     ''' <remarks></remarks>
     Private Sub WritePackageEdit()
         Dim ofilestream As StreamWriter = Nothing
-        Dim sFile As String = GlobalVariables.gsDir & "\MOF\Package.mof"
+        Dim sFile As String = gsDir & "\MOF\Package.mof"
         ' StreamWriter overwrites any existing file. There is no Try here, so an IO failure (for
         ' example a missing MOF folder) goes to the caller.
         ofilestream = New StreamWriter(sFile)
@@ -47,7 +47,7 @@ Partial Module ReportsModule
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub WriteSharePlusEdit()
-        Dim sFile As String = GlobalVariables.gsDir & "\MOF\Share.mof"
+        Dim sFile As String = gsDir & "\MOF\Share.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
         AddLine("Write Share Edit", enumLogType.Information)
         ofilestream.WriteLine("")
@@ -78,7 +78,7 @@ Partial Module ReportsModule
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub WriteSharePermissionEdit()
-        Dim sFile As String = GlobalVariables.gsDir & "\MOF\SharePermission.mof"
+        Dim sFile As String = gsDir & "\MOF\SharePermission.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
         AddLine("WriteSharePermissionEdit", enumLogType.Information)
         ofilestream.WriteLine("")
@@ -113,7 +113,7 @@ Partial Module ReportsModule
     Private Sub WriteLocalGroupEdit()
         ' This file is written directly under gsDir, not in the MOF subfolder that the share,
         ' permission, package and volume files use.
-        Dim sFile As String = GlobalVariables.gsDir & "\LocalGroup.mof"
+        Dim sFile As String = gsDir & "\LocalGroup.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
         ofilestream.WriteLine("")
         ofilestream.WriteLine("// Ralrato - Start Ralrato Local Group ")
@@ -143,7 +143,7 @@ Partial Module ReportsModule
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub WriteLocalUserEdit()
-        Dim sFile As String = GlobalVariables.gsDir & "\LocalUser.mof"
+        Dim sFile As String = gsDir & "\LocalUser.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
         ofilestream.WriteLine("")
         ofilestream.WriteLine("// Ralrato - Start Ralrato LocalUser ")
@@ -180,7 +180,7 @@ Partial Module ReportsModule
     ''' <remarks></remarks>
     Private Sub WriteNETEdit()
         ' Like LocalGroup and LocalUser, this file goes to gsDir itself rather than gsDir\MOF.
-        Dim sFile As String = GlobalVariables.gsDir & "\NET.mof"
+        Dim sFile As String = gsDir & "\NET.mof"
         Try
             Dim ofilestream As StreamWriter = New StreamWriter(sFile)
             ofilestream.WriteLine("")
@@ -220,7 +220,7 @@ Partial Module ReportsModule
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub WriteVolumesEdit()
-        Dim sFile As String = GlobalVariables.gsDir & "\MOF\Volumes.mof"
+        Dim sFile As String = gsDir & "\MOF\Volumes.mof"
         Try
             Dim ofilestream As StreamWriter = New StreamWriter(sFile)
             ofilestream.WriteLine("")
@@ -319,7 +319,7 @@ Partial Module ReportsModule
             AddLine("Invoke method occurred.", enumLogType.Information)
             ' Any nonzero StatusCode is only logged at level 3 and the method returns normally.
             ' Callers cannot tell a rejected import from a successful one except through the log.
-            If CUInt(oOutParams("StatusCode")) = CDbl("0") Then
+            If CUInt(oOutParams("StatusCode")) = 0 Then
                 AddLine(sFile & " MOF File was imported", enumLogType.Information)
             Else
                 AddLine(sFile & " MOF file was not imported.", enumLogType.Error)
@@ -338,7 +338,7 @@ Partial Module ReportsModule
     ''' </summary>
     ''' <remarks></remarks>
     Private Sub WriteOSMOFToFiles()
-        Dim sFile As String = GlobalVariables.gsDir & "\OS.mof"
+        Dim sFile As String = gsDir & "\OS.mof"
         Dim ofilestream As StreamWriter = New StreamWriter(sFile)
         ofilestream.WriteLine("[SMS_Report(TRUE), SMS_Group_Name(""ES Operating System""), SMS_Class_ID(""RALRATO|OPERATING_SYSTEM|1.0""),")
         ' Like the .NET class, this one lives in root\cimv2 rather than root\Ralrato.

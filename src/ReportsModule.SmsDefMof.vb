@@ -1,4 +1,3 @@
-Imports System
 Imports System.Management
 Imports Microsoft.Win32
 Imports System.IO

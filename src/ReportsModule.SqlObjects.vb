@@ -11,7 +11,7 @@ Partial Module ReportsModule
         Dim swNew As New StreamWriter(fsNew)
         Dim s As String
 
-        LineEnd = sLine.IndexOfAny("" & vbCrLf & "")
+        LineEnd = sLine.IndexOfAny(vbCrLf)
 
         Try
 
@@ -19,7 +19,7 @@ Partial Module ReportsModule
             ' WriteLine, and a trailing CRLF does not add an empty last line.
             Do While sLine <> ""
 
-                LineEnd = sLine.IndexOf("" & vbCrLf & "")
+                LineEnd = sLine.IndexOf(vbCrLf)
 
                 If LineEnd <> -1 Then
                     s = sLine.Substring(0, LineEnd)
@@ -192,9 +192,7 @@ Partial Module ReportsModule
                         ' A report's SQL objects sit in goSQL from iSQLEntryPoint for iNumSQL
                         ' entries. A count of zero creates none.
                         For j = .iSQLEntryPoint To .iSQLEntryPoint + .iNumSQL - 1
-                            Dim sType As String
-                            sType = goSQL(j).sType
-                            CreateSQL(j, sType)
+                            CreateSQL(j, goSQL(j).sType)
                         Next
                     End With
                     If gbCreateReports Then
@@ -213,10 +211,8 @@ Partial Module ReportsModule
                                 With gsListofReports(j)
 
                                     For h = .iSQLEntryPoint To .iSQLEntryPoint + .iNumSQL - 1
-                                        Dim sType As String
-                                        sType = goSQL(h).sType
                                         AddLine("Creating SP's for: " & gsListofReports(j).sName, enumLogType.Information)
-                                        CreateSQL(h, sType)
+                                        CreateSQL(h, goSQL(h).sType)
                                     Next
                                 End With
                                 If gbCreateReports Then
@@ -256,11 +252,9 @@ Partial Module ReportsModule
 
             mConn = New SqlConnection(msConnectionString)
             Dim sName As String
-            Dim sTyp As String
             sName = goSQL(iPos).sName
-            sTyp = sType
 
-            Select Case sTyp
+            Select Case sType
 
                 Case "P"
                     ' Drops any existing object of the same name and type first, since CREATE
@@ -277,7 +271,7 @@ Partial Module ReportsModule
 
             ExecuteSQLStmt(sSql, sName)
 
-            Select Case sTyp
+            Select Case sType
 
                 Case "P"
                     sSql = "Create Procedure " & sName & " " & goSQL(iPos).sDeclare & " with ENCRYPTION as " & sReturn & " Begin " & goSQL(iPos).sSQL & " End"
@@ -600,7 +594,7 @@ Partial Module ReportsModule
         Try
             mcmd.ExecuteNonQuery()
         Catch ex As SqlException
-            AddLine(ex.Message.ToString & sName, enumLogType.Error)
+            AddLine(ex.Message & sName, enumLogType.Error)
             mbCreated = False
         End Try
 
@@ -715,7 +709,6 @@ Partial Module ReportsModule
         End If
 
         mbCreated = False
-        Dim i As Integer = Len(sCommand)
         ExecuteSQLStmt(sCommand, sReportName)
 
         If mbCreated Then

@@ -44,7 +44,7 @@ Partial Module ReportsModule
         'Get path of XML file, if that fails, then assume same as app
         GetDirectoryPath()
         'Read the Command line to identify if there is an XMLfile in command line (i.e. The commandline would have "/XML=EvleMex.xml")
-        If CStr(ReadCommandLine("/XML")) = "True" Then
+        If ReadCommandLine("/XML") Then
             'Read the filename from command line
             gsXMLFile = ReadXMLFilename("XML")
         Else
@@ -310,7 +310,7 @@ Partial Module ReportsModule
                 AddLine(sRDLFile & " SRS Report has been created.", enumLogType.Information)
             End If
             Dim sReportPath As String = "/" & gsSRSFolder & "/" & gsParentFolder & "/" & sReportName
-            SetReportDataSources(("/" & gsSRSFolder & "/" & gsParentFolder & "/" & sReportName))
+            SetReportDataSources(sReportPath)
         Catch ex As Exception
             AddLine("Error handle triggered in CreateSRSReport." & ex.Message, enumLogType.Error)
             gbError = True
