@@ -598,7 +598,7 @@ Partial Module ReportsModule
             Dim objMOFizer As New Management.ManagementClass(sWMIPath, "SMS_InventoryReport", Nothing)
             Dim pMOFizer As Management.ManagementBaseObject = objMOFizer.GetMethodParameters("ImportInventoryReport")
             pMOFizer("InventoryReportID") = "{00000000-0000-0000-0000-000000000001}"
-            pMOFizer("ImportType") = 3
+            pMOFizer("ImportType") = BOTHCLASSANDREPORT
             pMOFizer("MofBuffer") = sMOFContents
             ' Only StatusCode 0 counts as imported. Any other code is logged at level 3, while
             ' exceptions from the connection or the call are logged at level 2 by the handler

@@ -308,7 +308,7 @@ Partial Module ReportsModule
             oClassToImport.GetMethodParameters("ImportInventoryReport")
             'Set the In Parameters InventoryReportID, ImportType and MofBuffer
             objParams("InventoryReportID") = "{00000000-0000-0000-0000-000000000001}"
-            objParams("ImportType") = 3
+            objParams("ImportType") = BOTHCLASSANDREPORT
             objParams("MofBuffer") = sMOF
             ' Execute the method and obtain the return values.
             Dim oOutParams As System.Management.ManagementBaseObject
