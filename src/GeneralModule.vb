@@ -44,7 +44,7 @@ Module GeneralModule
                 bQuoteStart = True
                 ' A new switch name starts here, after a switch that had no quoted value.
                 If Not bQuoteStop Then sValue = ""
-            ElseIf sThisChar = ChrW(34) And bQuoteStart Then
+            ElseIf sThisChar = ControlChars.Quote And bQuoteStart Then
                 ' Only the wanted switch moves on to collecting its value; any other name is
                 ' dropped at its quote.
                 If sSwitch = sValue Then
@@ -56,7 +56,7 @@ Module GeneralModule
                 End If
             Else
                 ' The closing quote ends the value.
-                If sThisChar = ChrW(34) And bQuoteStop Then
+                If sThisChar = ControlChars.Quote And bQuoteStop Then
                     Return (sValue)
                 ElseIf bQuoteStart Or bQuoteStop Then
                     sValue = sValue & sThisChar
